@@ -1,0 +1,49 @@
+Public Class Arrow
+    'tipo freccia fine
+    'ds = DashStyle
+    'Solid, Dash, Dot, DashDot, DashDotDot
+    'g = graphics
+
+    Sub ArrowEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
+        If pt.brushBitmap <> Nothing Then
+
+            Dim bmp As New Bitmap(pt.brushBitmap)
+            Dim bmpBrush As New TextureBrush(bmp)
+            Dim p As New Pen(bmpBrush, pt.penSize)
+            p.DashStyle = ds
+
+            p.EndCap = Drawing2D.LineCap.ArrowAnchor
+            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+
+        Else
+            Dim p As New Pen(pt.ForeColor, pt.penSize)
+            p.DashStyle = ds
+            p.EndCap = Drawing2D.LineCap.ArrowAnchor
+            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+        End If
+
+    End Sub
+
+    Sub ArrowStartEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
+        If pt.brushBitmap <> Nothing Then
+
+            Dim bmp As New Bitmap(pt.brushBitmap)
+            Dim bmpBrush As New TextureBrush(bmp)
+            Dim p As New Pen(bmpBrush, pt.penSize)
+            p.DashStyle = ds
+            p.StartCap = Drawing2D.LineCap.ArrowAnchor
+            p.EndCap = Drawing2D.LineCap.ArrowAnchor
+            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+
+        Else
+            Dim p As New Pen(pt.ForeColor, pt.penSize)
+            p.DashStyle = ds
+            p.StartCap = Drawing2D.LineCap.ArrowAnchor
+            p.EndCap = Drawing2D.LineCap.ArrowAnchor
+            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+        End If
+
+    End Sub
+
+
+End Class

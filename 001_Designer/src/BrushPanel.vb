@@ -1,0 +1,33 @@
+Imports System.ComponentModel
+Imports System.Windows.Forms
+Imports System.Windows.Forms.Design
+Imports System.Drawing.Design
+
+''' <summary>
+''' Opens frmBrushes modally and returns its _bitmap value as a string.
+''' </summary>
+Public Class BrushPanel
+    Inherits UITypeEditor
+    ''' <summary>
+    ''' A single dialog instance is reused, so its state carries over between edits.
+    ''' </summary>
+    Private frm As New frmBrushes()
+    Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
+        If ((Not (context) Is Nothing) And (Not (context.Instance) Is Nothing) And (Not (provider) Is Nothing)) Then
+            With frm
+                .StartPosition = FormStartPosition.CenterScreen
+                .ShowDialog()
+                value = ._bitmap
+            End With
+        End If
+        Return CStr(value)
+    End Function
+
+    Public Overloads Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
+        If Not (context Is Nothing) And Not (context.Instance Is Nothing) Then
+            ' Modal makes the property grid show an ellipsis button that calls EditValue.
+            Return UITypeEditorEditStyle.Modal
+        End If
+        Return MyBase.GetEditStyle(context)
+    End Function
+End Class

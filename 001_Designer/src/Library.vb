@@ -1,0 +1,140 @@
+Imports System.Windows.Forms
+Imports System.Drawing
+
+Public Class Library
+
+    Private pParent As Panel
+    Private pPicture As PictureBox
+    Private pPictDrag As PictureBox
+    Private nCount As Integer
+    Private bDown As Boolean
+    Private source As Principal
+    Private HscrollX As Integer = 0
+    Private VscrollY As Integer = 0
+    Private endDrag As Boolean
+
+    Public Sub New()
+
+    End Sub
+
+    ''' <summary>
+    ''' Each call adds the drag handlers to source again. Thumbnails go two per row, 80 px with 10
+    ''' px gaps: file n is at column n Mod 2, row n \ 2, so the third file sits at Left 10, Top 100.
+    ''' </summary>
+    Public Sub Load(_source As Principal, panMenu As Panel, imageDirectory As String)
+        panMenu.BackColor = Color.White
+        panMenu.AutoScroll = True
+        Dim col As Integer = 0
+        Dim row As Integer = 0
+        source = _source
+        source.AllowDrop = True
+        AddHandler source.DragEnter, AddressOf DragEnter
+        AddHandler source.DragDrop, AddressOf DragDrop
+
+        For Each _file As String In My.Computer.FileSystem.GetFiles(imageDirectory)
+
+            ' A file that fails to load still gets a PictureBox, placed with no image.
+            On Error Resume Next
+            pPicture = New PictureBox
+
+            pPicture.Height = 80
+            pPicture.Width = 80
+            pPicture.Image = Bitmap.FromFile(_file)
+            pPicture.SizeMode = PictureBoxSizeMode.StretchImage
+            pPicture.Top = 10 + (row) * (pPicture.Height + 10)
+            pPicture.Left = 10 + (col) * (pPicture.Width + 10)
+            pPicture.AllowDrop = True
+
+            AddHandler pPicture.MouseDown, AddressOf MouseDown
+            AddHandler pPicture.MouseMove, AddressOf MouseMove
+
+            If col < 1 Then
+                col = col + 1
+            Else
+                col = 0
+                row = row + 1
+            End If
+
+            pPicture.Visible = True
+            panMenu.Controls.Add(pPicture)
+
+        Next
+
+    End Sub
+
+    Private Sub MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        On Error Resume Next
+        ' Scroll offsets are saved at press time and added to the drop position in DragDrop.
+        HscrollX = source.Design.HorizontalScroll.Value
+        VscrollY = source.Design.VerticalScroll.Value
+        pPicture = CType(sender, PictureBox)
+
+        bDown = True
+        ' Re-arms DragDrop so each press adds at most one object.
+        endDrag = False
+
+    End Sub
+
+    Private Sub MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+
+        If bDown Then
+            ' The drag starts on the first move after a press. bDown is cleared so a press starts
+            ' only one drag.
+            pPicture.DoDragDrop(pPicture.Image, DragDropEffects.Copy)
+        End If
+        bDown = False
+
+    End Sub
+
+    Private Sub DragEnter(ByVal sender As Object, ByVal e As DragEventArgs)
+
+        ' Only bitmap data offered for copy is accepted.
+        If e.Data.GetDataPresent(DataFormats.Bitmap) AndAlso (e.AllowedEffect And DragDropEffects.Copy) <> 0 Then
+            e.Effect = DragDropEffects.Copy
+        Else
+            e.Effect = DragDropEffects.None
+        End If
+
+
+    End Sub
+
+    Private Sub DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
+        Dim prp As New ptObject
+        Dim sourceImage As Bitmap
+        sourceImage = CType(e.Data.GetData(DataFormats.Bitmap, True), Bitmap)
+        If endDrag = False Then
+            pPictDrag = New PictureBox
+            pPictDrag.Image = CType(sourceImage, Image)
+            ' DragEventArgs X and Y are screen coordinates. Top is raised by the image height so
+            ' the image's bottom edge sits at the pointer.
+            pPictDrag.Left = e.X + HscrollX
+            pPictDrag.Top = e.Y + VscrollY - sourceImage.Height
+            pPictDrag.Width = sourceImage.Width
+            pPictDrag.Height = sourceImage.Height
+            source.Design.Controls.Add(pPictDrag)
+            pPictDrag.BringToFront()
+            prp.name = "img" & source.objDesigner.getObjCount
+            prp.X1 = New Point(pPictDrag.Left, pPictDrag.Top)
+            ' The drawn object gets its own Bitmap copy, separate from the thumbnail's image.
+            prp.bitmap = New Bitmap(pPictDrag.Image)
+            ' X2 is the bottom-right corner: X1 plus the image size.
+            prp.X2 = New Point(prp.X1.X + sourceImage.Width, pPictDrag.Top + sourceImage.Height)
+            prp.draw = 15
+            prp.brightness = 1.2F
+            prp.contrast = 1
+            prp.gamma = 1
+            source.objDesigner.lstDrawOject.Add(prp)
+
+
+            ' The temporary PictureBox only supplied the position. The object is drawn from
+            ' lstDrawOject on the repaint that Invalidate requests.
+            source.Design.Controls.Remove(pPictDrag)
+            pPictDrag = Nothing
+            source.Design.Invalidate()
+            endDrag = True
+        End If
+
+    End Sub
+
+
+End Class
