@@ -102,7 +102,7 @@ Public Class Activation
 
     Public Sub CreateActivationPanel(ByRef parent As Panel)
         Dim p As New Panel
-        Dim img As String = CurDir() & "\Security.jpg"
+        Dim img As String = IO.Path.Combine(CurDir(), "Security.jpg")
         Dim fnt As New Font("Arial", 12)
         Dim fnts As New Font("Arial", 10)
         lblMessage = New Label

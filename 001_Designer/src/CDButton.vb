@@ -11,7 +11,7 @@ Partial Public Class CDButton
     ''' Pen wraps a GDI+ handle and implements IDisposable.
     ''' </summary>
     Private _pen As Pen
-    Private _penGray As Pen
+    Private _penGray As Pen = New Pen(Color.Gray)
     Private _penHover As Pen
     Private bSelected As Boolean
     ''' <summary>
@@ -51,25 +51,26 @@ Partial Public Class CDButton
     Const ICON_PEN As Integer = 19
     Const ICON_CUBE As Integer = 20
 
-    Private PaintCurve As String
-    Private PaintZoomM As String
-    Private PaintZoomP As String
-    Private PaintSelection As String
-    Private PaintCopy As String
-    Private PaintPaste As String
-    Private PaintGrid As String
-    Private PaintClear As String
-    Private PaintImage As String
-    Private PaintSechio As String
-    Private PaintText As String
-    Private PaintDelete As String
-    Private PaintExit As String
-    Private PaintOK As String
-    Private PaintCancel As String
-    Private PaintArrow As String
-    Private PaintArrowSE As String
-    Private PaintPen As String
-    Private PaintCube As String
+    ' Missing art: the icons' pixel tables are blank.
+    Private PaintCurve As String = ""
+    Private PaintZoomM As String = ""
+    Private PaintZoomP As String = ""
+    Private PaintSelection As String = ""
+    Private PaintCopy As String = ""
+    Private PaintPaste As String = ""
+    Private PaintGrid As String = ""
+    Private PaintClear As String = ""
+    Private PaintImage As String = ""
+    Private PaintSechio As String = ""
+    Private PaintText As String = ""
+    Private PaintDelete As String = ""
+    Private PaintExit As String = ""
+    Private PaintOK As String = ""
+    Private PaintCancel As String = ""
+    Private PaintArrow As String = ""
+    Private PaintArrowSE As String = ""
+    Private PaintPen As String = ""
+    Private PaintCube As String = ""
 
 
 End Class

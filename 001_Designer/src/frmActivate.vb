@@ -2,7 +2,7 @@ Public Class frmActivate
     Dim activateSoftware As Activation
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim img As String = CurDir() & "\sfondoblureg.png"
+        Dim img As String = IO.Path.Combine(CurDir(), "sfondoblureg.png")
 
         activateSoftware = New Activation(Me)
         If Not activateSoftware.CheckActivationCode Then

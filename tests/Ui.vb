@@ -1,0 +1,69 @@
+Imports System.ComponentModel
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives the programs' own forms the way a user does: from the output folder, where their files
+''' are copied, with mouse and key events raised on the controls.
+''' </summary>
+Module Ui
+    Sub Home()
+        ChDir(AppDomain.CurrentDomain.BaseDirectory)
+    End Sub
+
+    Function Shown(Of T As Form)(ByVal form As T) As T
+        Home()
+        form.Show()
+        Pump()
+        Return form
+    End Function
+
+    Sub Pump()
+        For i As Integer = 1 To 5
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Sub Raise(ByVal ctrl As Control, ByVal name As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctrl, {e})
+    End Sub
+
+    Sub Mouse(ByVal ctrl As Control, ByVal name As String, ByVal x As Integer, ByVal y As Integer, Optional ByVal button As MouseButtons = MouseButtons.Left)
+        Raise(ctrl, name, New MouseEventArgs(button, 1, x, y, 0))
+    End Sub
+
+    Sub Drag(ByVal ctrl As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        Mouse(ctrl, "OnMouseDown", x1, y1)
+        Mouse(ctrl, "OnMouseMove", (x1 + x2) \ 2, (y1 + y2) \ 2)
+        Mouse(ctrl, "OnMouseMove", x2, y2)
+        Mouse(ctrl, "OnMouseUp", x2, y2)
+    End Sub
+
+    Sub Click(ByVal ctrl As Control)
+        Raise(ctrl, "OnClick", EventArgs.Empty)
+    End Sub
+
+    Sub Key(ByVal ctrl As Control, ByVal keys As Keys)
+        Raise(ctrl, "OnKeyDown", New KeyEventArgs(keys))
+    End Sub
+
+    ''' <summary>
+    ''' A change typed into a property grid row: the value is set and the grid told of it.
+    ''' </summary>
+    Sub Edit(ByVal grid As PropertyGrid, ByVal name As String, ByVal value As Object)
+        Dim prop As PropertyDescriptor = TypeDescriptor.GetProperties(grid.SelectedObject)(name)
+        Dim old As Object = prop.GetValue(grid.SelectedObject)
+        prop.SetValue(grid.SelectedObject, value)
+        GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New PropertyValueChangedEventArgs(Nothing, old)})
+    End Sub
+
+    Function All(Of T As Control)(ByVal root As Control) As List(Of T)
+        Dim found As New List(Of T)
+        For Each c As Control In root.Controls
+            If TypeOf c Is T Then found.Add(CType(c, T))
+            found.AddRange(All(Of T)(c))
+        Next
+        Return found
+    End Function
+End Module
