@@ -1121,6 +1121,7 @@ Public Class Designer
 
     Public Sub Clear()
         source.nMode = Tipo_Object.Clear
+        Update()
     End Sub
 
     Public Sub KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)

@@ -1,9 +1,9 @@
 Imports System
 
 Public Interface ISettings
-    Sub SaveSetting(ByVal _xmlAppSetting As String)
+    Sub SalvaSetting(ByVal _xmlAppSetting As String)
     Sub Load()
-    Sub SaveSetting(ByRef obj As ptObject)
+    Sub SalvaSetting(ByRef obj As ptObject)
     Sub Load(ByVal obj As ptObject)
     ''' <summary>
     ''' Declared without As, so the return type is Object.

@@ -123,7 +123,7 @@ Public Class Library
             ' The stored object gets its own new Bitmap, separate from the PictureBox image.
             img.bitmap = New Bitmap(pPictDrag.Image)
             img.X2 = New Point(img.X1.X + b.Width, pPictDrag.Top + b.Height)
-            img.draw = DrawMode.STRATCHBMP
+            img.draw = Tipo_Object.Image
             img.brightness = 1.2F
             img.contrast = 1
             img.gamma = 1

@@ -241,7 +241,7 @@ Public Class ObjSetting
 #End Region
 
     'DateModify=25/04/2012 - aggiunto _dcube
-    Public Sub SaveSetting(ByRef obj As ptObject) Implements ISettings.SaveSetting
+    Public Sub SaveSetting(ByRef obj As ptObject) Implements ISettings.SalvaSetting
         obj.font = _Font
         obj.FillColor = _FillColor
         obj.FillColor2 = _FillColor2
@@ -278,7 +278,7 @@ Public Class ObjSetting
     End Sub
 
 
-    Public Sub SaveSetting(ByVal _xmlAppSetting As String) Implements ISettings.SaveSetting
+    Public Sub SaveSetting(ByVal _xmlAppSetting As String) Implements ISettings.SalvaSetting
 
     End Sub
 

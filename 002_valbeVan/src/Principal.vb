@@ -20,6 +20,22 @@ Public Class Principal
     Private bActivated As Boolean = False
     Public bCopy As Boolean
     Public bPaste As Boolean
+    ''' <summary>
+    ''' The names Designer's canvas code reads for DrawPan and bPaste.
+    ''' </summary>
+    Friend ReadOnly Property Design() As Panel
+        Get
+            Return DrawPan
+        End Get
+    End Property
+    Public Property bIncolla() As Boolean
+        Get
+            Return bPaste
+        End Get
+        Set(ByVal value As Boolean)
+            bPaste = value
+        End Set
+    End Property
     Public arrCaption(2) As String
     Public arrpCaption(2) As String
     Public Shared xmlAppSetting As String = "AppSetting.xml"
@@ -300,7 +316,7 @@ Public Class Principal
     ''' </summary>
     Private Sub btnMenu_click(sender As Object, e As System.EventArgs)
         Dim btn As Button = sender
-        For Each tag In PropertiesPan.Controls
+        For Each tag As Object In PropertiesPan.Controls
             If (tag.name <> "tooltip") Then
                 tag.foreColor = _appSettings.MenuForeColor
             End If
@@ -414,7 +430,7 @@ Public Class Principal
     End Sub
 
     Public Sub setButtonSelectiobSelected()
-        For Each tag In panelToolBarDesign.Controls
+        For Each tag As Object In panelToolBarDesign.Controls
             If (TypeOf tag Is CDButton) Then
                 If (tag.TabIndex = SELECTION) Then
                     tag.setSelected(True)
@@ -429,7 +445,7 @@ Public Class Principal
 
         Me.Cursor = Cursors.Arrow 'reset cursor
 
-        For Each tag In panelToolBarDesign.Controls
+        For Each tag As Object In panelToolBarDesign.Controls
 
             If (TypeOf tag Is CDButton) Then
                 tag.setSelected(False)
@@ -437,7 +453,7 @@ Public Class Principal
         Next
         Dim cbutton As CDButton = CType(sender, CDButton)
 
-        For Each tag In panelToolBarDesign.Controls
+        For Each tag As Object In panelToolBarDesign.Controls
             If (TypeOf tag Is CDButton) Then
                 tag.setSelected(False)
                 If (cbutton.TabIndex = tag.TabIndex) Then
@@ -553,7 +569,7 @@ Public Class Principal
             End If
             If ((arrButton(0).BackColor <> _appSettings.MenuBackColor) Or (arrButton(0).ForeColor <> _appSettings.MenuForeColor)) Then
 
-                For Each tag In ToolBarPan.Controls
+                For Each tag As Object In ToolBarPan.Controls
                     If (TypeOf tag Is CDButton) Then
                         tag.updateIconsColor(_appSettings.MenuBackColor, _appSettings.MenuForeColor)
                     End If

@@ -1,0 +1,47 @@
+Imports valbeVan
+
+Public Class ValbeVanTests
+    <Fact>
+    Public Sub PrincipalLoadsWithItsTabsToolbarAndMenu()
+        Dim p As Principal = Shown(New Principal)
+        Assert.IsType(Of Global.valbeVan.ValbeVan)(p.objValbeVan)
+        Assert.Equal(5, All(Of CTab)(p.ToolBarPan).Count)
+        Assert.Equal(21, All(Of CDButton)(p.ToolBarPan).Count)
+        Assert.Equal({"File", "View", "Options"}, All(Of Label)(p.MenuPan).Select(Function(l) l.Text))
+        p.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AShapeDrawnOnTheCanvasIsInTheDrawing()
+        Dim p As Principal = Shown(New Principal)
+        Click(All(Of CDButton)(p.ToolBarPan).Single(Function(b) b.TabIndex = Principal.LINE))
+        Drag(p.DrawPan, 30, 30, 120, 80)
+        Dim line As ptObject = p.objValbeVan.lstDrawOject.Single()
+        Assert.Equal(CInt(Tipo_Object.singleLine), line.draw)
+        Assert.Equal(New Point(120, 80), line.X2)
+        p.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MenuFileNewClearsTheDrawing()
+        Dim p As Principal = Shown(New Principal)
+        p.nMode = Principal.RECTANGLE
+        Drag(p.DrawPan, 30, 30, 120, 80)
+        Assert.Single(p.objValbeVan.lstDrawOject)
+        Click(All(Of Label)(p).Single(Function(l) l.Text.Trim.StartsWith("New")))
+        Assert.Empty(p.objValbeVan.lstDrawOject)
+        p.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ItsOptionsGridSavesItsSettings()
+        Dim p As Principal = Shown(New Principal)
+        Dim grid As PPropertyGrid = All(Of PPropertyGrid)(p.PropertiesPan).First(Function(g) g.SelectedObject Is p._appSettings)
+        Edit(grid, "MenuBackColor", Color.FromArgb(255, 0, 0, 128))
+        p.Close()
+        Dim again As New AppSettings
+        again.Load()
+        Assert.Equal(Color.FromArgb(255, 0, 0, 128).ToArgb, again.MenuBackColor.ToArgb)
+        IO.File.Delete(Principal.xmlAppSetting)
+    End Sub
+End Class
