@@ -67,3 +67,23 @@ Module Ui
         Return found
     End Function
 End Module
+
+''' <summary>
+''' Answers the next file dialog a job opens: types the file name and confirms.
+''' </summary>
+Module Dialogs
+    Sub Answer(ByVal path As String)
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.Text.Length > 0 AndAlso All(Of Button)(f).Any(Function(b) b.Text = "Save" Or b.Text = "Open") Then
+                                       t.Stop()
+                                       All(Of ComboBox)(f)(1).Text = path
+                                       All(Of Button)(f).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+End Module

@@ -44,4 +44,16 @@ Public Class ValbeVanTests
         Assert.Equal(Color.FromArgb(255, 0, 0, 128).ToArgb, again.MenuBackColor.ToArgb)
         IO.File.Delete(Principal.xmlAppSetting)
     End Sub
+
+    <Fact>
+    Public Sub AGraphicsPictureDroppedOnTheCanvasBecomesOneImage()
+        Dim p As Principal = Shown(New Principal)
+        Click(p.PropertiesPan.Controls.OfType(Of Button).Single(Function(b) b.Text.Trim = "Grafics"))
+        Dim pic As PictureBox = All(Of PictureBox)(p.PropertiesPan).First()
+        Assert.NotNull(pic.Image)
+        Mouse(pic, "OnMouseDown", 5, 5)
+        Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, pic.Image), 0, 300, 200, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.Equal(CInt(Tipo_Object.Image), p.objValbeVan.lstDrawOject.Single().draw)
+        p.Close()
+    End Sub
 End Class

@@ -108,8 +108,8 @@ Public Class DesignSettings
         _size = New Size(800, 600)
         _DesignBackColor = Color.White
         _DesignForeColor = Color.Black
-        _DesignFillColor = Color.White
-        _DesignFillColor2 = Color.SkyBlue
+        _DesignFillColor = Color.LightSkyBlue
+        _DesignFillColor2 = Color.RoyalBlue
         _DesignDirectionText = "Horizontal"
         If Not File.Exists(Principal.xmlDesignSetting) Then Exit Sub
 

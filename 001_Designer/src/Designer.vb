@@ -1802,8 +1802,8 @@ Public Class Designer
                 writer.WriteElementString("X2X", pt.X2.X)
                 writer.WriteElementString("X2Y", pt.X2.Y)
                 If Not pt.bitmap Is Nothing Then
-                    pt.bitmap.Save(pathString & "\objBitmap" & k & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
-                    writer.WriteElementString("Bitmap", pathString & "\objBitmap" & k & ".bmp")
+                    pt.bitmap.Save(IO.Path.Combine(pathString, "objBitmap" & k & ".bmp"), System.Drawing.Imaging.ImageFormat.Bmp)
+                    writer.WriteElementString("Bitmap", IO.Path.Combine(pathString, "objBitmap" & k & ".bmp"))
                     k += 1
                 Else
                     writer.WriteElementString("Bitmap", "")

@@ -11,7 +11,7 @@ Public Class Library
     Private source As Principal
     Private HscrollX As Integer = 0
     Private VscrollY As Integer = 0
-    Private endDrag As Boolean
+    Private endDrag As Boolean = True
 
     Public Sub New()
 

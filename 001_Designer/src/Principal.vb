@@ -341,9 +341,9 @@ Public Class Principal
         libraryImage = New Library()
         ' The library folders are resolved from the current directory, so they follow the working
         ' directory rather than the executable location.
-        libraryImage.Load(Me, panMenu(2), CurDir & "\Buttons\grafici")
+        libraryImage.Load(Me, panMenu(2), IO.Path.Combine(CurDir, "Buttons", "grafici"))
         libraryIcons = New Library()
-        libraryIcons.Load(Me, panMenu(3), CurDir & "\Buttons\icons")
+        libraryIcons.Load(Me, panMenu(3), IO.Path.Combine(CurDir, "Buttons", "icons"))
         UpdateColors()
         hhelp = New Help()
         hhelp.Load(Me, panMenu(4))

@@ -41,6 +41,7 @@ Public Class Slider
         AddHandler pPanel.MouseDown, AddressOf MouseDown
         AddHandler pPanel.MouseMove, AddressOf MouseMove
         AddHandler pPanel.MouseUp, AddressOf MouseUp
+        ShowColor()
         Return pPanel
     End Function
 
@@ -78,11 +79,18 @@ Public Class Slider
         If Not bMouseDown Or e.Button <> MouseButtons.Left Then Exit Sub
         Dim x As Integer = Math.Max(0, Math.Min(TrackWidth(), e.X - 6))
         value = minValue + CInt(x * (maxValue - minValue) / TrackWidth())
+        ShowColor()
+        pPanel.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' The swatch takes this slider's value in its channel.
+    ''' </summary>
+    Private Sub ShowColor()
         Dim c As Color = frm.panBackColor.BackColor
         Dim rgb() As Integer = {c.R, c.G, c.B}
         rgb(Channel()) = value
         frm.panBackColor.BackColor = Color.FromArgb(rgb(0), rgb(1), rgb(2))
-        pPanel.Invalidate()
     End Sub
 
     Private Sub Paint(ByVal sender As Object, ByVal e As PaintEventArgs)

@@ -275,9 +275,9 @@ Public Class Principal
         Me.WindowState = FormWindowState.Maximized
         libraryImage = New Library()
         ' The folder is taken from the current working directory, not the program folder.
-        libraryImage.Load(Me, panMenu(2), FileSystem.CurDir & "\graphics")
+        libraryImage.Load(Me, panMenu(2), IO.Path.Combine(FileSystem.CurDir, "graphics"))
         libraryIcons = New Library()
-        libraryImage.Load(Me, panMenu(3), FileSystem.CurDir & "\icons")
+        libraryImage.Load(Me, panMenu(3), IO.Path.Combine(FileSystem.CurDir, "icons"))
         UpdateColors()
 
         hhelp = New Help()
