@@ -6,7 +6,7 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         Inherits Control
 
         Public ReadOnly ChartAreas As New List(Of ChartArea)
-        Public ReadOnly Series As New List(Of Series)
+        Public ReadOnly Series As New SeriesCollection(Me)
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             e.Graphics.Clear(Color.White)
@@ -34,6 +34,23 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         Line
     End Enum
 
+    ''' <summary>
+    ''' The chart's series; a point added to one of them redraws the chart.
+    ''' </summary>
+    Friend Class SeriesCollection
+        Inherits ObjectModel.Collection(Of Series)
+        Private chart As Chart
+
+        Public Sub New(ByVal owner As Chart)
+            chart = owner
+        End Sub
+
+        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As Series)
+            item.Points.chart = chart
+            MyBase.InsertItem(index, item)
+        End Sub
+    End Class
+
     Friend Class Series
         Public ReadOnly Points As New DataPointCollection
         Public ChartType As SeriesChartType
@@ -42,9 +59,11 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
 
     Friend Class DataPointCollection
         Inherits List(Of PointF)
+        Friend chart As Chart
 
         Public Sub AddXY(ByVal x As Double, ByVal y As Double)
             Add(New PointF(CSng(x), CSng(y)))
+            If chart IsNot Nothing Then chart.Invalidate()
         End Sub
     End Class
 End Namespace

@@ -76,6 +76,12 @@ Public Class Calcolo
         chartCalcolo.Top = panelCalcolo.Top + 10
         chartCalcolo.Width = 400
         chartCalcolo.Height = 400
+        ' Disegna_Grafico_2APPR plots the fitted curve as Series(2).
+        chartCalcolo.ChartAreas.Add(New ChartArea())
+        For i As Integer = 0 To 2
+            chartCalcolo.Series.Add(New Series())
+            chartCalcolo.Series(i).ChartType = SeriesChartType.Line
+        Next
         panelCalcolo.Controls.Add(chartCalcolo)
 
         btnCalcolo = New Button()
@@ -198,7 +204,7 @@ Public Class Calcolo
         Dim i As Integer
 
         For i = 0 To Numero_Punti - 1
-            TEMP = Calcolo_Matrice_Coefficienti_x_Punto(CX(i), CY(i))
+            TEMP = Calcolo_Matrice_Coefficienti_x_Punto(CX(i), CY(i), w0)
             MAT_INC(0, 0) += TEMP(0, 0)
             MAT_INC(0, 1) += TEMP(0, 1)
             MAT_INC(0, 2) += TEMP(0, 2)
@@ -221,7 +227,7 @@ Public Class Calcolo
         Dim i As Integer
 
         For i = 0 To Numero_Punti - 1
-            TEMP = Calcolo_Matrice_Termini_Noti_x_Punto(CX(i), CY(i))
+            TEMP = Calcolo_Matrice_Termini_Noti_x_Punto(CX(i), CY(i), w0)
             Mat_TN(0) += TEMP(0)
             Mat_TN(1) += TEMP(1)
             Mat_TN(2) += TEMP(2)
@@ -249,7 +255,6 @@ Public Class Calcolo
         Det3 As Object
 
         Det = Determinante(Matrice_Incompleta)
-        Det = 5 'inserito
         If Det <> 0 Then
             Mat_S(0, 0) = Vettore_TN(0)
             Mat_S(0, 1) = Matrice_Incompleta(0, 1)
@@ -297,14 +302,14 @@ Public Class Calcolo
         End If
     End Function
 
-    Private Function Risolvi_Sistema_Lineare()
+    Private Function Risolvi_Sistema_Lineare(ByVal w0 As Single)
         Dim Matr_Incompleta(,) As Single, _
         Matr_TN() As Single, _
         Output() As Single, _
-        w As Short
+        w As Single
 
         '---------INSERIMENTO W0 -----------
-        w = 5
+        w = w0
         '----------------------------------
 
         Matr_Incompleta = Matrice_Incompleta_Sommatoria(Vettore_Ax, Vettore_Ay, w)
