@@ -139,9 +139,9 @@ Public Class Geolocal
         Dim srgFoto As String = "TestGPS.jpg"
         Dim bmp As New Bitmap(srgFoto)
 
-        ' Written as text with a comma decimal separator; nothing here parses it.
-        arrCtrlTextBox(LATITUDINE).Text = "41,94257"
-        arrCtrlTextBox(LOGITUDINE).Text = "12,52046"
+        ' GPS tags: 1 latitude ref, 2 latitude, 3 longitude ref, 4 longitude.
+        arrCtrlTextBox(LATITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(1), bmp.GetPropertyItem(2))
+        arrCtrlTextBox(LOGITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(3), bmp.GetPropertyItem(4))
 
     End Sub
 
