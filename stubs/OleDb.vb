@@ -45,14 +45,29 @@ Namespace Global.System.Data.OleDb
             command = New SqliteCommand(OleDbConnection.Jet(sql), conn.Sqlite)
         End Sub
 
-        Public ReadOnly Property Parameters() As SqliteParameterCollection
+        Public ReadOnly Property Parameters() As OleDbParameterCollection
             Get
-                Return command.Parameters
+                Return New OleDbParameterCollection(command.Parameters)
             End Get
         End Property
 
         Public Function ExecuteNonQuery() As Integer
             Return command.ExecuteNonQuery()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' OLE DB binds its "?" placeholders by position and does not use the names.
+    ''' </summary>
+    Friend Class OleDbParameterCollection
+        Private parameters As SqliteParameterCollection
+
+        Public Sub New(ByVal sqliteParameters As SqliteParameterCollection)
+            parameters = sqliteParameters
+        End Sub
+
+        Public Function AddWithValue(ByVal name As String, ByVal value As Object) As SqliteParameter
+            Return parameters.AddWithValue(Nothing, value)
         End Function
     End Class
 

@@ -159,12 +159,38 @@ Public Class Anagrafica
         dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
     End Sub
 
+    ''' <summary>
+    ''' Writes the four boxes into the selected row, found by its values.
+    ''' </summary>
     Private Sub UpdateAnag(ByVal sender As Object, ByVal e As EventArgs)
-
+        If dataGrid.CurrentRow Is Nothing OrElse dataGrid.CurrentRow.IsNewRow Then Exit Sub
+        Try
+            connectDb.ExecuteQuery("UPDATE Anagrafica SET Nome = ?, Cognome = ?, DataNascita = ?, Indirizzo = ? " & _
+                                   "WHERE Nome = ? AND Cognome = ? AND DataNascita = ? AND Indirizzo = ?", _
+                                   {arrCtrlTextBox(0).Text, arrCtrlTextBox(1).Text, arrCtrlTextBox(2).Text, arrCtrlTextBox(3).Text, _
+                                    dataGrid(0, dataGrid.CurrentRow.Index).Value, dataGrid(1, dataGrid.CurrentRow.Index).Value, _
+                                    dataGrid(2, dataGrid.CurrentRow.Index).Value, dataGrid(3, dataGrid.CurrentRow.Index).Value})
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Exit Sub
+        End Try
+        dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
     End Sub
 
+    ''' <summary>
+    ''' Deletes the selected row, found by its values.
+    ''' </summary>
     Private Sub DeleteAnag(ByVal sender As Object, ByVal e As EventArgs)
-
+        If dataGrid.CurrentRow Is Nothing OrElse dataGrid.CurrentRow.IsNewRow Then Exit Sub
+        Try
+            connectDb.ExecuteQuery("DELETE FROM Anagrafica WHERE Nome = ? AND Cognome = ? AND DataNascita = ? AND Indirizzo = ?", _
+                                   {dataGrid(0, dataGrid.CurrentRow.Index).Value, dataGrid(1, dataGrid.CurrentRow.Index).Value, _
+                                    dataGrid(2, dataGrid.CurrentRow.Index).Value, dataGrid(3, dataGrid.CurrentRow.Index).Value})
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Exit Sub
+        End Try
+        dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
     End Sub
 
     Private Sub SelectItem(ByVal sender As Object, ByVal e As EventArgs)

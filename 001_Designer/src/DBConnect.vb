@@ -58,5 +58,19 @@ Public Class DBConnect
 
     End Sub
 
+    ''' <summary>
+    ''' Runs a query whose "?" placeholders take values, in order.
+    ''' </summary>
+    Public Sub ExecuteQuery(ByVal queryString As String, ByVal values() As Object)
+        If Not isOpen Then
+            Exit Sub
+        End If
+        Dim command As New OleDbCommand(queryString, Conn)
+        For Each value As Object In values
+            command.Parameters.AddWithValue("?", value)
+        Next
+        command.ExecuteNonQuery()
+    End Sub
+
 
 End Class
