@@ -56,4 +56,17 @@ Public Class ValbeVanTests
         Assert.Equal(CInt(Tipo_Object.Image), p.objValbeVan.lstDrawOject.Single().draw)
         p.Close()
     End Sub
+
+    <Fact>
+    Public Sub ThePrintTabMakesAPdfOfTheDrawing()
+        Dim p As Principal = Shown(New Principal)
+        Dim folder As String = IO.Path.Combine(CurDir(), "Pdf")
+        If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
+        p.nMode = Principal.RECTANGLE
+        Drag(p.DrawPan, 30, 30, 120, 80)
+        Click(All(Of CTab)(p.ToolBarPan)(1))
+        Dim pdf As String = IO.File.ReadAllText(IO.Directory.GetFiles(folder, "*.pdf").Single())
+        Assert.Contains("/Width " & p.objValbeVan.getBitmap().Width, pdf)
+        p.Close()
+    End Sub
 End Class

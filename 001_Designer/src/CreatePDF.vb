@@ -19,15 +19,15 @@ Public Class CreatePDF
         ' after a failed step.
         On Error Resume Next
         Dim pdfPath As String = CurDir()
-        Dim Dire As String = Dir(CurDir() + "\Pdf", vbDirectory)
+        Dim Dire As String = Dir(IO.Path.Combine(CurDir(), "Pdf"), vbDirectory)
         If Dire = "" Then
-            MkDir(CurDir() + "\Pdf")
+            MkDir(IO.Path.Combine(CurDir(), "Pdf"))
         End If
-        Dire = CurDir() + "\Pdf"
+        Dire = IO.Path.Combine(CurDir(), "Pdf")
 
         ' Hour, minute and second are not padded, so 9:05:07 gives OutFile957.pdf.
-        Dim pdfFile As String = Dire & "\OutFile" & Date.Now.Hour & Date.Now.Minute & Date.Now.Second & ".pdf"
-        Dim imgFile As String = Dire & "\OutIma" & Date.Now.Hour & Date.Now.Minute & Date.Now.Second & ".jpeg"
+        Dim pdfFile As String = IO.Path.Combine(Dire, "OutFile" & Date.Now.Hour & Date.Now.Minute & Date.Now.Second & ".pdf")
+        Dim imgFile As String = IO.Path.Combine(Dire, "OutIma" & Date.Now.Hour & Date.Now.Minute & Date.Now.Second & ".jpeg")
         Dim iw As Integer = bmp.Width
         Dim ih As Integer = bmp.Height
         ' Page size in points is pixels × 72 / dpi, e.g. 960 px at 96 dpi gives 720. The result is

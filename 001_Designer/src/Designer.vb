@@ -98,6 +98,8 @@ Public Class Designer
         ' in this class. Drawing beyond that area is clipped even if the control grows later;
         ' Resize only redraws.
         bm = New Bitmap(source.Design.Width * 2, source.Design.Height * 2, Imaging.PixelFormat.Format32bppArgb)
+        ' The screen's resolution, as Windows gives a new bitmap; the PDF's page size is read from it.
+        bm.SetResolution(96, 96)
     End Sub
 
     '---------------------------------------------------------------------
