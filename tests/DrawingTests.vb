@@ -203,4 +203,29 @@ Public Class DrawingTests
         Assert.Equal(14, p.objDesigner.lstSelDrawOject.Single().dCube)
     End Sub
 
+
+    <Fact>
+    Public Sub TheColorsEditorReturnsTheColourOfItsSlidersOnConfermaOnly()
+        Dim colors As frmColors = Shown(New frmColors)
+        Dim green As Panel = colors.Controls.OfType(Of Panel).Where(Function(c) c IsNot colors.panBackColor).ElementAt(1)
+        Mouse(green, "OnMouseDown", 6 + 207, 25)
+        Mouse(green, "OnMouseUp", 6 + 207, 25)
+        Assert.Equal(Color.FromArgb(0, 255, 0).ToArgb, colors.panBackColor.BackColor.ToArgb)
+        Click(colors.btnCancel)
+        Assert.Equal("0;0;0", colors._color)
+        Click(colors.btnOK)
+        Assert.Equal("0;255;0", colors._color)
+    End Sub
+
+    <Fact>
+    Public Sub ABrushChosenInThePopupFillsTheObjectWithItsTexture()
+        Tool(Principal.RECTANGLE) : Drag(p.Design, 40, 40, 140, 100)
+        Tool(Principal.SELECTION) : ClickAt(90, 70)
+        Mouse(p.Design, "OnMouseMove", 135, 38)
+        Dim brushes As frmBrushes = Shown(New frmBrushes)
+        Click(All(Of PictureBox)(brushes).First())
+        Edit(All(Of PPropertyGrid)(p.Design).Single(), "BrushBitmap", brushes._bitmap)
+        Assert.Equal(brushes._bitmap, Drawing().Single().brushBitmap)
+        Assert.Equal(New Bitmap(brushes._bitmap).GetPixel(0, 0).ToArgb, p.objDesigner.getBitmap().GetPixel(70, 90).ToArgb)
+    End Sub
 End Class
