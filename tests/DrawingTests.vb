@@ -115,12 +115,11 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
-    Public Sub ALibraryPictureDroppedOnTheCanvasBecomesOneImage()
+    Public Sub ALibraryPictureDraggedWithTheMouseBecomesOneImageWhereDropped()
         Click(p.Properties.Controls.OfType(Of Button).Single(Function(b) b.Text.Trim = "Grafici"))
         Dim pic As PictureBox = All(Of PictureBox)(p.Properties).First()
         Assert.NotNull(pic.Image)
-        Mouse(pic, "OnMouseDown", 5, 5)
-        Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, pic.Image), 0, 300, 200, DragDropEffects.Copy, DragDropEffects.Copy))
+        MouseDrag(pic.PointToScreen(New Point(40, 40)), p.Design.PointToScreen(New Point(300, 200)))
         Dim image As ptObject = Drawing().Single()
         Assert.Equal(CInt(Tipo_Object.Image), image.draw)
         Assert.Equal(New Point(300, 200 - pic.Image.Height), image.X1)

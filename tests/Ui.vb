@@ -40,6 +40,23 @@ Module Ui
         Mouse(ctrl, "OnMouseUp", x2, y2)
     End Sub
 
+    ''' <summary>
+    ''' A drag with the real pointer (xdotool): press at from, move, release at target. A drag that
+    ''' the release did not end is cancelled with Esc, so that no drop comes after it.
+    ''' </summary>
+    Sub MouseDrag(ByVal from As Point, ByVal target As Point)
+        Dim user As Process = Process.Start("xdotool", String.Format("mousemove {0} {1} sleep 0.3 mousedown 1 sleep 0.3 mousemove {2} {1} sleep 0.3 mousemove {3} {4} sleep 0.5 mouseup 1 sleep 1", from.X, from.Y, from.X - 5, target.X, target.Y))
+        Dim stuck As New Timer With {.Interval = 2000}
+        AddHandler stuck.Tick, Sub() If user.HasExited Then Process.Start("xdotool", "key Escape").WaitForExit()
+        stuck.Start()
+        Do Until user.HasExited
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        stuck.Stop()
+        Pump()
+    End Sub
+
     Sub Click(ByVal ctrl As Control)
         Raise(ctrl, "OnClick", EventArgs.Empty)
     End Sub

@@ -46,14 +46,15 @@ Public Class ValbeVanTests
     End Sub
 
     <Fact>
-    Public Sub AGraphicsPictureDroppedOnTheCanvasBecomesOneImage()
+    Public Sub AGraphicsPictureDraggedWithTheMouseBecomesOneImageWhereDropped()
         Dim p As Principal = Shown(New Principal)
         Click(p.PropertiesPan.Controls.OfType(Of Button).Single(Function(b) b.Text.Trim = "Grafics"))
         Dim pic As PictureBox = All(Of PictureBox)(p.PropertiesPan).First()
         Assert.NotNull(pic.Image)
-        Mouse(pic, "OnMouseDown", 5, 5)
-        Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, pic.Image), 0, 300, 200, DragDropEffects.Copy, DragDropEffects.Copy))
-        Assert.Equal(CInt(Tipo_Object.Image), p.objValbeVan.lstDrawOject.Single().draw)
+        MouseDrag(pic.PointToScreen(New Point(40, 40)), p.DrawPan.PointToScreen(New Point(300, 200)))
+        Dim image As ptObject = p.objValbeVan.lstDrawOject.Single()
+        Assert.Equal(CInt(Tipo_Object.Image), image.draw)
+        Assert.Equal(New Point(300, 200 - pic.Image.Height), image.X1)
         p.Close()
     End Sub
 

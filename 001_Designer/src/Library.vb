@@ -78,11 +78,11 @@ Public Class Library
     Private Sub MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
 
         If bDown Then
-            ' The drag starts on the first move after a press. bDown is cleared so a press starts
-            ' only one drag.
-            pPicture.DoDragDrop(pPicture.Image, DragDropEffects.Copy)
+            ' The drag starts on the first move after a press. bDown is cleared before it, so a
+            ' press starts only one drag, also where the drag's loop hands moves back to the picture.
+            bDown = False
+            pPicture.DoDragDrop(New DataObject(DataFormats.Bitmap, pPicture.Image), DragDropEffects.Copy)
         End If
-        bDown = False
 
     End Sub
 
@@ -105,10 +105,11 @@ Public Class Library
         If endDrag = False Then
             pPictDrag = New PictureBox
             pPictDrag.Image = CType(sourceImage, Image)
-            ' DragEventArgs X and Y are screen coordinates. Top is raised by the image height so
-            ' the image's bottom edge sits at the pointer.
-            pPictDrag.Left = e.X + HscrollX
-            pPictDrag.Top = e.Y + VscrollY - sourceImage.Height
+            ' DragEventArgs X and Y are screen coordinates, taken into the canvas's own. Top is
+            ' raised by the image height so the image's bottom edge sits at the pointer.
+            Dim drop As Point = source.Design.PointToClient(New Point(e.X, e.Y))
+            pPictDrag.Left = drop.X + HscrollX
+            pPictDrag.Top = drop.Y + VscrollY - sourceImage.Height
             pPictDrag.Width = sourceImage.Width
             pPictDrag.Height = sourceImage.Height
             source.Design.Controls.Add(pPictDrag)

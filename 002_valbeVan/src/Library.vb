@@ -78,11 +78,12 @@ Public Class Library
     End Sub
 
     Private Sub MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
-        ' bDown is cleared after the first move, so each press starts DoDragDrop only once.
+        ' bDown is cleared on the first move, before the drag, so each press starts DoDragDrop
+        ' only once, also where the drag's loop hands moves back to the picture.
         If bDown Then
-            pPicture.DoDragDrop(pPicture.Image, DragDropEffects.Copy)
+            bDown = False
+            pPicture.DoDragDrop(New DataObject(DataFormats.Bitmap, pPicture.Image), DragDropEffects.Copy)
         End If
-        bDown = False
     End Sub
 
 
@@ -109,10 +110,12 @@ Public Class Library
         If Not endDrag Then
             pPictDrag = New PictureBox
             pPictDrag.Image = b
-            pPictDrag.Left = e.X + HscrollX
+            ' The drop point comes in screen coordinates and is taken into the drawing panel's.
+            Dim drop As Point = source.DrawPan.PointToClient(New Point(e.X, e.Y))
+            pPictDrag.Left = drop.X + HscrollX
             ' Top subtracts the bitmap height, so the drop point becomes the image's lower-left
             ' corner.
-            pPictDrag.Top = e.Y + VscrollY - b.Height
+            pPictDrag.Top = drop.Y + VscrollY - b.Height
             pPictDrag.Width = b.Width
             pPictDrag.Height = b.Height
             source.DrawPan.Controls.Add(pPictDrag)
