@@ -140,8 +140,11 @@ Public Class DrawingTests
         If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
         IO.Directory.CreateDirectory(folder)
         Tool(Principal.CUBO) : Drag(p.Design, 40, 80, 140, 140)
+        Dim picture As New Bitmap(20, 10)
+        Graphics.FromImage(picture).Clear(Color.Blue)
+        Dim drop As Point = p.Design.PointToScreen(New Point(300, 200))
         Mouse(All(Of PictureBox)(p.Properties).First(), "OnMouseDown", 5, 5)
-        Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, New Bitmap(20, 10)), 0, 300, 200, DragDropEffects.Copy, DragDropEffects.Copy))
+        Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, picture), 0, drop.X, drop.Y, DragDropEffects.Copy, DragDropEffects.Copy))
         Dim saved As List(Of String) = Drawing().Select(Function(o) o.name & o.draw & o.X1.ToString & o.X2.ToString).OrderBy(Function(s) s).ToList()
         Answer(IO.Path.Combine(folder, "drawing.xml"))
         p.objDesigner.SalvaProgetto()
@@ -150,7 +153,12 @@ Public Class DrawingTests
         Answer(IO.Path.Combine(folder, "drawing.xml"))
         p.objDesigner.LoadProject()
         Assert.Equal(saved, Drawing().Select(Function(o) o.name & o.draw & o.X1.ToString & o.X2.ToString).OrderBy(Function(s) s))
-        Assert.Equal(New Size(20, 10), Drawing().Single(Function(o) o.bitmap IsNot Nothing).bitmap.Size)
+        Dim reopened As ptObject = Drawing().Single(Function(o) o.bitmap IsNot Nothing)
+        Assert.Equal(New Size(20, 10), reopened.bitmap.Size)
+        ' Painted again: the cube's back edge and the inside of the picture.
+        Dim canvas As Bitmap = p.objDesigner.getBitmap()
+        Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(110, 30).ToArgb)
+        Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(reopened.X1.X + 10, reopened.X1.Y + 5).ToArgb)
     End Sub
 
     <Fact>

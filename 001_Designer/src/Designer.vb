@@ -1837,8 +1837,10 @@ Public Class Designer
         If Not strFileName = "" Then
 
             ' Objects read are appended to the current drawing; nothing is cleared first.
-            ' Unsaved fields keep their defaults. bringToFront, for example, stays False, so
-            ' loaded objects sort beneath those drawn in this session.
+            ' The colours, pen and picture settings that the file doesn't hold are given as the
+            ' canvas gives them to a new object when its record ends. Other unsaved fields keep
+            ' their defaults. bringToFront, for example, stays False, so loaded objects sort
+            ' beneath those drawn in this session.
             Dim reader = XmlReader.Create(strFileName)
             Dim pt As New ptObject
             pt = Nothing
@@ -1905,7 +1907,8 @@ Public Class Designer
                         ' Color.ToString gives "Color [A=255, R=10, G=20, B=30]" for colors
                         ' built from ARGB values, but "Color [Black]" for named ones. Only the
                         ' first form contains "=", so a named color, such as the black pen
-                        ' SalvaProgetto substitutes, leaves penLine unset. In the example,
+                        ' SalvaProgetto substitutes, leaves penLine unset and the object takes
+                        ' the design fore color. In the example,
                         ' dropping the brackets and splitting on commas yields "Color A=255",
                         ' " R=10", " G=20" and " B=30", and the text after each "=" gives 255,
                         ' 10, 20 and 30.
@@ -1923,6 +1926,15 @@ Public Class Designer
                         ' reaching it ends the record: the object is stored and a blank one is
                         ' started. A record without this element is never added to the
                         ' drawing.
+                        pt.ForeColor = If(pt.penLine Is Nothing, source._designSettings.DesignForeColor, pt.penLine.Color)
+                        pt.FillColor = source._designSettings.DesignFillColor
+                        pt.FillColor2 = source._designSettings.DesignFillColor2
+                        pt.penSize = 1.0F
+                        pt.penStyle = "______________________"
+                        pt.dCube = 50
+                        pt.brightness = 1.2F
+                        pt.contrast = 1.0
+                        pt.gamma = 1.0
                         lstDrawOject.Add(pt)
                         pt = Nothing
                         pt = New ptObject
