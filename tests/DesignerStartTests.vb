@@ -41,6 +41,20 @@ Public Class DesignerStartTests
     End Sub
 
     <Fact>
+    Public Sub TheMenuColourAndFontSetInTheirGridReachTheToolbarAndTheMenu()
+        Dim p As Principal = Shown(New Principal)
+        Dim grid As PPropertyGrid = All(Of PPropertyGrid)(p.Properties).First(Function(g) g.SelectedObject Is p._appSettings)
+        Edit(grid, "MenuBackColor", Color.FromArgb(255, 10, 20, 30))
+        Edit(grid, "ApplicationFont", New Font(FontFamily.GenericSansSerif, 11))
+        Dim button As CDButton = All(Of CDButton)(p.PanelToolBar).First()
+        Assert.Equal(Color.FromArgb(255, 10, 20, 30), GetType(CDButton).GetField("_backColor", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(button))
+        Assert.Equal(New Point(Principal.FILL, 11), New Point(button.Top, CInt(button.Font.Size)))
+        Assert.Equal(Color.FromArgb(255, 10, 20, 30), All(Of Label)(p).Single(Function(l) l.Text.Trim.StartsWith("Apri")).BackColor)
+        p.Close()
+        IO.File.Delete(Principal.xmlAppSetting)
+    End Sub
+
+    <Fact>
     Public Sub APropertyChangedInTheObjectPopupChangesTheObjectOnTheCanvas()
         Dim p As Principal = Shown(New Principal)
         p.nMode = Principal.RECTANGLE

@@ -28,7 +28,9 @@ Public Class DrawingTests
         Tool(Principal.PEN)
         Drag(p.Design, 300, 200, 310, 210)
         Tool(Principal.CURVE)
-        ClickAt(30, 200) : ClickAt(90, 180) : ClickAt(60, 260)
+        ClickAt(30, 200) : ClickAt(90, 180)
+        Assert.Equal(p._designSettings.DesignBackColor.ToArgb, p.objDesigner.getBitmap().GetPixel(40, 150).ToArgb)
+        ClickAt(60, 260)
         Mouse(p.Design, "OnMouseDown", 60, 260, MouseButtons.Right)
         Tool(Principal.LABEL)
         ClickAt(400, 40)
@@ -73,8 +75,9 @@ Public Class DrawingTests
         Assert.Equal(New Point(150, 60), Drawing().Last().X1)
         Tool(Principal.DELETE)
         Assert.Single(Drawing())
+        Tool(Principal.RECTANGLE) : Drag(p.Design, 40, 40, 140, 100)
         Key(p.Design, Keys.ControlKey) : Key(p.Design, Keys.Z)
-        Assert.Equal(2, Drawing().Count)
+        Assert.Equal(3, Drawing().Select(Function(o) o.name).Distinct().Count())
     End Sub
 
     <Fact>
@@ -89,6 +92,7 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub GridZoomAndTurnChangeTheViewAndSpaceResetsIt()
+        Tool(Principal.BULLONE) : Drag(p.Design, 300, 200, 360, 240)
         Tool(Principal.RECTANGLE) : Drag(p.Design, 40, 40, 140, 100)
         Dim before As Integer = p.objDesigner.getBitmap().GetPixel(139, 70).ToArgb
         Tool(Principal.ZOOM_P)
@@ -145,20 +149,28 @@ Public Class DrawingTests
         Dim drop As Point = p.Design.PointToScreen(New Point(300, 200))
         Mouse(All(Of PictureBox)(p.Properties).First(), "OnMouseDown", 5, 5)
         Raise(p, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.Bitmap, picture), 0, drop.X, drop.Y, DragDropEffects.Copy, DragDropEffects.Copy))
-        Dim saved As List(Of String) = Drawing().Select(Function(o) o.name & o.draw & o.X1.ToString & o.X2.ToString).OrderBy(Function(s) s).ToList()
+        Tool(Principal.LABEL) : ClickAt(400, 40)
+        p.objDesigner.editText.Text = "Ciao"
+        Raise(p.objDesigner.editText, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Tool(Principal.CURVE) : ClickAt(30, 200) : ClickAt(90, 180) : ClickAt(60, 260)
+        Mouse(p.Design, "OnMouseDown", 60, 260, MouseButtons.Right)
+        Dim record As Func(Of ptObject, String) = Function(o) o.name & o.draw & o.X1.ToString & o.X2.ToString & o.text & If(o.font Is Nothing, "", o.font.ToString) & If(o.lstPtCurve Is Nothing, "", String.Join(";", o.lstPtCurve.Cast(Of PointF))) & o.ForeColor.ToArgb
+        Dim saved As List(Of String) = Drawing().Select(record).OrderBy(Function(s) s).ToList()
         Answer(IO.Path.Combine(folder, "drawing.xml"))
         p.objDesigner.SalvaProgetto()
         Assert.True(IO.File.Exists(IO.Path.Combine(folder, "objBitmap1.bmp")))
         Tool(Principal.CLEAR)
         Answer(IO.Path.Combine(folder, "drawing.xml"))
         p.objDesigner.LoadProject()
-        Assert.Equal(saved, Drawing().Select(Function(o) o.name & o.draw & o.X1.ToString & o.X2.ToString).OrderBy(Function(s) s))
+        Assert.Equal(saved, Drawing().Select(record).OrderBy(Function(s) s))
         Dim reopened As ptObject = Drawing().Single(Function(o) o.bitmap IsNot Nothing)
         Assert.Equal(New Size(20, 10), reopened.bitmap.Size)
         ' Painted again: the cube's back edge and the inside of the picture.
         Dim canvas As Bitmap = p.objDesigner.getBitmap()
         Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(110, 30).ToArgb)
         Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(reopened.X1.X + 10, reopened.X1.Y + 5).ToArgb)
+        Tool(Principal.SELECTION) : ClickAt(405, 45)
+        Assert.Equal("Ciao", p.objDesigner.lstSelDrawOject.Single().text)
     End Sub
 
     <Fact>

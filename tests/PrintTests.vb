@@ -23,10 +23,20 @@ Public Class PrintTests
         Dim jpeg As Integer = text.IndexOf(" stream" & vbCrLf) + 9
         Assert.Equal({&HFF, &HD8}, {pdf(jpeg), pdf(jpeg + 1)})
         Assert.True(text.IndexOf("endstream", jpeg) - jpeg > 100)
+        Assert.Contains("<</Type /Pages /Count 1/Kids [6 0 R]", text)
+        Dim content As Integer = text.IndexOf(">>stream" & vbCrLf) + 10
+        Dim length As Integer = CInt(text.Substring(text.LastIndexOf("/Length ", content) + 8).Split(">"c)(0))
+        Assert.StartsWith("endstream", text.Substring(content + length))
+        Dim browser As WebBrowser = p.stmPdf.acrobat
+        Assert.Equal(New Rectangle(Point.Empty, browser.Parent.Size), browser.Bounds)
         Threading.Thread.Sleep(1100)
         Click(stampa)
         Dim newest As String = IO.Directory.GetFiles(folder, "*.pdf").Single()
         Assert.NotEqual(first, newest)
+        IO.Directory.Delete(folder, True)
+        IO.File.WriteAllText(folder, "")
+        Assert.ThrowsAny(Of Exception)(Function() New CreatePDF().CreatePdf(bmp))
+        IO.File.Delete(folder)
         p.Close()
     End Sub
 End Class

@@ -89,7 +89,7 @@ End Module
 ''' Answers the next file dialog a job opens: types the file name and confirms.
 ''' </summary>
 Module Dialogs
-    Sub Answer(ByVal path As String)
+    Function Answer(ByVal path As String) As Timer
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
@@ -102,5 +102,6 @@ Module Dialogs
                                Next
                            End Sub
         t.Start()
-    End Sub
+        Return t
+    End Function
 End Module

@@ -30,6 +30,12 @@ Public Class ValbeVanTests
         Assert.Single(p.objValbeVan.lstDrawOject)
         Click(All(Of Label)(p).Single(Function(l) l.Text.Trim.StartsWith("New")))
         Assert.Empty(p.objValbeVan.lstDrawOject)
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "property-test.xml")
+        IO.File.Delete(path)
+        Dim dialog As Timer = Answer(path)
+        Click(All(Of Label)(p).Single(Function(l) l.Text.Trim = "Save property"))
+        dialog.Stop()
+        Assert.False(IO.File.Exists(path))
         p.Close()
     End Sub
 
@@ -38,6 +44,8 @@ Public Class ValbeVanTests
         Dim p As Principal = Shown(New Principal)
         Dim grid As PPropertyGrid = All(Of PPropertyGrid)(p.PropertiesPan).First(Function(g) g.SelectedObject Is p._appSettings)
         Edit(grid, "MenuBackColor", Color.FromArgb(255, 0, 0, 128))
+        Assert.Equal(Color.FromArgb(255, 0, 0, 128), GetType(CDButton).GetField("_backColor", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(All(Of CDButton)(p.ToolBarPan).First()))
+        Assert.Equal(Color.FromArgb(255, 0, 0, 128), All(Of Label)(p).Single(Function(l) l.Text.Trim.StartsWith("New")).BackColor)
         p.Close()
         Dim again As New AppSettings
         again.Load()
@@ -68,6 +76,8 @@ Public Class ValbeVanTests
         Click(All(Of CTab)(p.ToolBarPan)(1))
         Dim pdf As String = IO.File.ReadAllText(IO.Directory.GetFiles(folder, "*.pdf").Single())
         Assert.Contains("/Width " & p.objValbeVan.getBitmap().Width, pdf)
+        Dim browser As WebBrowser = p.stmPdf.acrobat
+        Assert.Equal(New Rectangle(Point.Empty, browser.Parent.Size), browser.Bounds)
         p.Close()
     End Sub
 End Class

@@ -15,9 +15,8 @@ Public Class CreatePDF
     End Sub
 
     Public Function CreatePdf(ByVal bmp As Bitmap)
-        ' Any failing statement is skipped and the next one runs, so pdfFile is returned even
-        ' after a failed step.
-        On Error Resume Next
+        ' A failing step raises its error to the caller, so pdfFile is returned only when the
+        ' PDF was written.
         Dim pdfPath As String = CurDir()
         Dim Dire As String = Dir(IO.Path.Combine(CurDir(), "Pdf"), vbDirectory)
         If Dire = "" Then
@@ -56,7 +55,7 @@ Public Class CreatePDF
         out = File.Create(pdfFile)
 
         ' Holds each object's start offset. An object's number is off.Count after its Add, so the
-        ' objects are 1 to 5 in write order, matching the fixed refs 2, 3, 4 and 5.
+        ' objects are 1 to 6 in write order, matching the fixed refs 2, 3, 4, 5 and 6.
         Dim off As New ArrayList
 
         WriStr("%PDF-1.5" & vbCrLf)
@@ -65,19 +64,13 @@ Public Class CreatePDF
         WriStr(off.Count & " 0 obj <</Type /Catalog" & vbCrLf & "/Pages 2 0 R>>" & vbCrLf & "endobj" & vbCrLf)
 
         off.Add(out.Position)
-        WriStr(off.Count & " 0 obj <</Count 1" & "/Kids [ <<" & vbCrLf &
-               "/Type /Page" & vbCrLf &
-               "/Parent 2 0 R" & vbCrLf &
-               "/MediaBox [0 0 " & w & " " & h & "]" & vbCrLf &
-               "/Resources<<  /ProcSet [/PDF /ImageC]" & vbCrLf &
-               " /XObject <</Im1 4 0 R >>  >>" & vbCrLf &
-               "/Contents 3 0 R" & vbCrLf &
-               ">>" & vbCrLf &
-               " ]" & vbCrLf &
+        ' The page tree: the page itself is object 6, written after the image's length.
+        WriStr(off.Count & " 0 obj <</Type /Pages /Count 1" & "/Kids [6 0 R]" & vbCrLf &
                ">>" & vbCrLf &
                "endobj" & vbCrLf)
 
-        ' cm scales the unit image square to w × h points, so the picture fills the MediaBox.
+        ' cm scales the unit image square to w × h points, so the picture fills the MediaBox. The
+        ' leading line break ends the stream keyword, so Length leaves its two bytes out.
         Dim im3 As String = "" & vbCrLf &
                             "q" & vbCrLf &
                             w & " 0 0 " & h & " 0 0 cm" & vbCrLf &
@@ -85,7 +78,7 @@ Public Class CreatePDF
                             "Q" & vbCrLf
 
         off.Add(out.Position)
-        WriStr(off.Count & " 0 obj <</Length " & im3.Length & ">>stream" & im3 &
+        WriStr(off.Count & " 0 obj <</Length " & (im3.Length - 2) & ">>stream" & im3 &
                "endstream" & vbCrLf &
                "endobj" & vbCrLf)
 
@@ -120,6 +113,17 @@ Public Class CreatePDF
         off.Add(out.Position)
 
         Me.WriStr(off.Count & " 0 obj " & len.ToString & " endobj" & vbCrLf & "")
+
+        off.Add(out.Position)
+        Me.WriStr(off.Count & " 0 obj <<" & vbCrLf &
+               "/Type /Page" & vbCrLf &
+               "/Parent 2 0 R" & vbCrLf &
+               "/MediaBox [0 0 " & w & " " & h & "]" & vbCrLf &
+               "/Resources<<  /ProcSet [/PDF /ImageC]" & vbCrLf &
+               " /XObject <</Im1 4 0 R >>  >>" & vbCrLf &
+               "/Contents 3 0 R" & vbCrLf &
+               ">>" & vbCrLf &
+               "endobj" & vbCrLf)
 
 
 

@@ -118,12 +118,12 @@ Public Class Designer
                         ' False and RuotaRight passes True.
                         obj.rotation = IIf(left, obj.rotation + 3, obj.rotation - 3)
                         For i = 0 To tline.Length - 1
-                            ' With rotation 0, k is 1 and then 145, so the first two angles
-                            ' are 73 and 217 degrees (times theta for radians), 144 degrees
-                            ' apart. Only tline(0) and tline(1) are used below, and each
+                            ' With rotation 0, k is 1 and then 181, so the first two angles
+                            ' are 73 and 253 degrees (times theta for radians), the two ends of
+                            ' a diameter. Only tline(0) and tline(1) are used below, and each
                             ' Rotate call shifts both by 3 degrees.
                             tline(i) = theta * (s + k + obj.rotation)
-                            k += 144
+                            k += 180
                         Next
                         Dim x0 As Integer
                         Dim y0 As Integer
@@ -153,6 +153,13 @@ Public Class Designer
                     Case Tipo_Object.Image
                         obj.rotation = IIf(left, obj.rotation + 3, obj.rotation - 3)
                         drawImageRot(obj)
+                        For Each pt As ptObject In lstDrawOject
+                            If pt.name = obj.name Then
+                                lstDrawOject.Remove(pt)
+                                Exit For
+                            End If
+                        Next
+                    Case Else
                         For Each pt As ptObject In lstDrawOject
                             If pt.name = obj.name Then
                                 lstDrawOject.Remove(pt)
@@ -661,7 +668,7 @@ Public Class Designer
         myGraphicsPath.AddLine(pt.X1.X + CInt((pt.X2.X - pt.X1.X) / 2), pt.X2.Y + CInt((pt.X2.Y - pt.X1.Y) / 2), pt.X2.X, pt.X2.Y) ' Linea dx basso
         g.DrawPath(myPen, myGraphicsPath)
         g.FillPath(myLGB, myGraphicsPath)
-        g.ResetTransform()
+        g.Transform = gmatrix
     End Sub
 
     Private Sub DrawLabel(ByVal pt As ptObject)
@@ -789,7 +796,7 @@ Public Class Designer
         ' where the figure sits.
         Dim brush As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(temp, System.Drawing.Color.White, System.Drawing.Color.Red, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
         g.FillPath(brush, path)
-        g.ResetTransform()
+        g.Transform = gmatrix
     End Sub
 
     Public Sub Draw()
@@ -867,7 +874,7 @@ Public Class Designer
             End Select
 
             If Not pt.rotation = 0 Then
-                g.ResetTransform()
+                g.Transform = gmatrix
             End If
 
         Next
@@ -903,7 +910,7 @@ Public Class Designer
             End Select
 
             If Not pt.rotation = 0 Then
-                g.ResetTransform()
+                g.Transform = gmatrix
             End If
         Next
 
@@ -948,7 +955,7 @@ Public Class Designer
             End Select
 
             If Not pt.rotation = 0 Then
-                g.ResetTransform()
+                g.Transform = gmatrix
             End If
             DrawCursor(g, pt)
         Next
@@ -974,7 +981,7 @@ Public Class Designer
 
             If points.Count > 1 Then
                 g.DrawLines(myPen, points.ToArray)
-                Dim myArray(points.Count()) As PointF
+                Dim myArray(points.Count() - 1) As PointF
                 For i = 0 To points.Count() - 1
                     myArray(i) = points(i)
                 Next
@@ -1010,7 +1017,7 @@ Public Class Designer
                     Case Tipo_Object.ellipse
                         g.FillEllipse(myLGB, ptFillR.X1.X + 1, ptFillR.X1.Y + 1, ptFillR.X2.X - ptFillR.X1.X - 1, ptFillR.X2.Y - ptFillR.X1.Y - 1)
                     Case Tipo_Object.Curve
-                        Dim myArray(ptFillR.lstPtCurve.Count) As PointF
+                        Dim myArray(ptFillR.lstPtCurve.Count - 1) As PointF
                         For i = 0 To ptFillR.lstPtCurve.Count - 1
                             myArray(i) = ptFillR.lstPtCurve(i)
                         Next
@@ -1071,10 +1078,10 @@ Public Class Designer
     End Sub
 
     Private Sub DDrawImage(ByRef pt As ptObject)
-        ' The adjusted copy is stored back in pt.bitmap through ByRef, so a later call on the
-        ' same variable starts from the adjusted image.
-        pt.bitmap = AdjustImage(pt.bitmap, pt.brightness, pt.contrast, pt.gamma)
-        g.DrawImage(pt.bitmap, pt.X1.X, pt.X1.Y, pt.X2.X - pt.X1.X, pt.X2.Y - pt.X1.Y)
+        ' The adjusted copy is drawn and then released; pt.bitmap stays the original.
+        Dim adjusted As Bitmap = AdjustImage(pt.bitmap, pt.brightness, pt.contrast, pt.gamma)
+        g.DrawImage(adjusted, pt.X1.X, pt.X1.Y, pt.X2.X - pt.X1.X, pt.X2.Y - pt.X1.Y)
+        adjusted.Dispose()
     End Sub
 
     ''' <summary>
@@ -1116,6 +1123,7 @@ Public Class Designer
         gr.DrawImage(original, New Rectangle(Point.Empty,
         new_bm.Size), 0, 0, original.Width, original.Height,
         GraphicsUnit.Pixel, attributes)
+        gr.Dispose()
 
         ' Return the result.
         Return new_bm
@@ -1309,7 +1317,7 @@ Public Class Designer
                 ptObjectC = Nothing
                 ptObjectC.X1.X = e.Location.X + HscrollX
                 ptObjectC.X1.Y = e.Location.Y + VscrollY
-                ptObjectC.name = "obj" & (lstDrawOject.Count + 1)
+                ptObjectC.name = NewName()
                 ptObjectC.orderDesign = lstDrawOject.Count + 1
                 ptObjectC.dCube = 50
                 ' The first click in text mode shows the box at the click point; a click while
@@ -1354,7 +1362,7 @@ Public Class Designer
         ' and this method never resets it.
         If source.nMode = Tipo_Object.Curve And Not bFinalizeDrawCurve Then
             Dim ptCurve As New ptObject
-            ptCurve.name = "obj" & (lstDrawOject.Count + 1)
+            ptCurve.name = NewName()
             ptCurve.orderDesign = lstDrawOject.Count + 1
             ptCurve.lstPtCurve = New ArrayList
             For Each pt In lstCurveDrawOject
@@ -1532,7 +1540,7 @@ Public Class Designer
                 If source.nMode = Tipo_Object.Pen Then
                     ptObjectC = Nothing
                     source.Cursor = New Cursor("Pen.cur")
-                    ptObjectC.name = "obj" & (lstDrawOject.Count + 1)
+                    ptObjectC.name = NewName()
                     ptObjectC.orderDesign = lstDrawOject.Count + 1
                     ptObjectC.X1.X = e.Location.X + HscrollX
                     ptObjectC.X1.Y = e.Location.Y + VscrollY
@@ -1664,7 +1672,7 @@ Public Class Designer
         ' Empty or whitespace-only text just hides the box; no object is added.
         If Not Trim(editText.Text) = "" Then
 
-            ptObjectC.name = "obj" & (lstDrawOject.Count + 1)
+            ptObjectC.name = NewName()
             ptObjectC.orderDesign = lstDrawOject.Count + 1
             ptObjectC.text = editText.Text
             ptObjectC.text.Trim()
@@ -1734,7 +1742,7 @@ Public Class Designer
             ptObjectC.bitmap = source.imageBitmap
             ptObjectC.bringToFront = True
 
-            ptObjectC.name = "obj" & (lstDrawOject.Count + 1)
+            ptObjectC.name = NewName()
             ptObjectC.orderDesign = lstDrawOject.Count + 1
             lstDrawOject.Add(ptObjectC)
             ptObjectC = Nothing
@@ -1791,8 +1799,8 @@ Public Class Designer
             writer.WriteStartElement("Project") ' <Project>
             k = 1
             ' Each object is written as a flat run of elements with no wrapper, ending with
-            ' PenLineColor, which LoadProject treats as the end of a record. Only name, draw,
-            ' the two points, bitmap and pen color are saved.
+            ' PenLineColor, which LoadProject treats as the end of a record. Curve points are
+            ' written as "x y" pairs separated by ";", colours as ARGB numbers.
             For Each pt As ptObject In lstDrawOject
                 If pt.penLine Is Nothing Then
                     pt.penLine = New Pen(Color.Black)
@@ -1810,6 +1818,21 @@ Public Class Designer
                 Else
                     writer.WriteElementString("Bitmap", "")
                 End If
+                writer.WriteElementString("text", pt.text)
+                writer.WriteElementString("font", If(pt.font Is Nothing, "", New FontConverter().ConvertToInvariantString(pt.font)))
+                writer.WriteElementString("directionText", pt.directionText)
+                writer.WriteElementString("curve", If(pt.lstPtCurve Is Nothing, "", String.Join(";", pt.lstPtCurve.Cast(Of PointF).Select(Function(c) c.X & " " & c.Y))))
+                writer.WriteElementString("ForeColor", pt.ForeColor.ToArgb)
+                writer.WriteElementString("FillColor", pt.FillColor.ToArgb)
+                writer.WriteElementString("FillColor2", pt.FillColor2.ToArgb)
+                writer.WriteElementString("brushBitmap", pt.brushBitmap)
+                writer.WriteElementString("penSize", pt.penSize)
+                writer.WriteElementString("penStyle", pt.penStyle)
+                writer.WriteElementString("dCube", pt.dCube)
+                writer.WriteElementString("rotation", pt.rotation)
+                writer.WriteElementString("brightness", pt.brightness)
+                writer.WriteElementString("contrast", pt.contrast)
+                writer.WriteElementString("gamma", pt.gamma)
 
                 writer.WriteElementString("PenLineColor", pt.penLine.Color.ToString)
             Next
@@ -1837,10 +1860,11 @@ Public Class Designer
         If Not strFileName = "" Then
 
             ' Objects read are appended to the current drawing; nothing is cleared first.
-            ' The colours, pen and picture settings that the file doesn't hold are given as the
-            ' canvas gives them to a new object when its record ends. Other unsaved fields keep
-            ' their defaults. bringToFront, for example, stays False, so loaded objects sort
-            ' beneath those drawn in this session.
+            ' Each record starts with the fill colours, pen and picture settings that the
+            ' canvas gives a new object, so a file written without them still draws; the
+            ' elements that follow replace them. Other unsaved fields keep their defaults.
+            ' bringToFront, for example, stays False, so loaded objects sort beneath those
+            ' drawn in this session.
             Dim reader = XmlReader.Create(strFileName)
             Dim pt As New ptObject
             pt = Nothing
@@ -1859,6 +1883,14 @@ Public Class Designer
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "name" Then
                         pt.name = reader.ReadElementString
+                        pt.FillColor = source._designSettings.DesignFillColor
+                        pt.FillColor2 = source._designSettings.DesignFillColor2
+                        pt.penSize = 1.0F
+                        pt.penStyle = "______________________"
+                        pt.dCube = 50
+                        pt.brightness = 1.2F
+                        pt.contrast = 1.0
+                        pt.gamma = 1.0
                         flag = True
                     End If
 
@@ -1902,6 +1934,88 @@ Public Class Designer
                         flag = True
                     End If
 
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "text" Then
+                        pt.text = reader.ReadElementString
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "font" Then
+                        Dim p As String = reader.ReadElementString
+                        If Not p = "" Then pt.font = New FontConverter().ConvertFromInvariantString(p)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "directionText" Then
+                        pt.directionText = reader.ReadElementString
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "curve" Then
+                        Dim p As String = reader.ReadElementString
+                        If Not p = "" Then
+                            pt.lstPtCurve = New ArrayList
+                            For Each c As String In p.Split(";"c)
+                                pt.lstPtCurve.Add(New PointF(CSng(c.Split(" "c)(0)), CSng(c.Split(" "c)(1))))
+                            Next
+                        End If
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "ForeColor" Then
+                        pt.ForeColor = Color.FromArgb(CInt(reader.ReadElementString))
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "FillColor" Then
+                        pt.FillColor = Color.FromArgb(CInt(reader.ReadElementString))
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "FillColor2" Then
+                        pt.FillColor2 = Color.FromArgb(CInt(reader.ReadElementString))
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "brushBitmap" Then
+                        pt.brushBitmap = reader.ReadElementString
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "penSize" Then
+                        pt.penSize = CSng(reader.ReadElementString)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "penStyle" Then
+                        pt.penStyle = reader.ReadElementString
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "dCube" Then
+                        pt.dCube = CInt(reader.ReadElementString)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "rotation" Then
+                        pt.rotation = CSng(reader.ReadElementString)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "brightness" Then
+                        pt.brightness = CSng(reader.ReadElementString)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "contrast" Then
+                        pt.contrast = CSng(reader.ReadElementString)
+                        flag = True
+                    End If
+
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "gamma" Then
+                        pt.gamma = CSng(reader.ReadElementString)
+                        flag = True
+                    End If
+
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "PenLineColor" Then
                         Dim p As String = reader.ReadElementString
                         ' Color.ToString gives "Color [A=255, R=10, G=20, B=30]" for colors
@@ -1925,16 +2039,8 @@ Public Class Designer
                         ' PenLineColor is the last element written for each object, so
                         ' reaching it ends the record: the object is stored and a blank one is
                         ' started. A record without this element is never added to the
-                        ' drawing.
-                        pt.ForeColor = If(pt.penLine Is Nothing, source._designSettings.DesignForeColor, pt.penLine.Color)
-                        pt.FillColor = source._designSettings.DesignFillColor
-                        pt.FillColor2 = source._designSettings.DesignFillColor2
-                        pt.penSize = 1.0F
-                        pt.penStyle = "______________________"
-                        pt.dCube = 50
-                        pt.brightness = 1.2F
-                        pt.contrast = 1.0
-                        pt.gamma = 1.0
+                        ' drawing. A file without ForeColor gives the pen colour.
+                        If pt.ForeColor.IsEmpty Then pt.ForeColor = If(pt.penLine Is Nothing, source._designSettings.DesignForeColor, pt.penLine.Color)
                         lstDrawOject.Add(pt)
                         pt = Nothing
                         pt = New ptObject
@@ -1963,6 +2069,18 @@ Public Class Designer
         source.dmenu.MenuLeave()
     End Sub
 
+    ''' <summary>
+    ''' "obj" and one more than the highest number in use, counting the deleted objects that
+    ''' Ctrl+Z can bring back, so a name is never given twice.
+    ''' </summary>
+    Private Function NewName() As String
+        Dim n As Integer = 0
+        For Each pt As ptObject In lstDrawOject.Concat(lstRedoDrawOject)
+            n = Math.Max(n, CInt(Val(Mid(pt.name, 4))))
+        Next
+        Return "obj" & (n + 1)
+    End Function
+
     Public Sub CopySelectedObject()
         lstCopiedSelDrawOject.Clear()
         For Each pt As ptObject In lstSelDrawOject
@@ -1977,7 +2095,7 @@ Public Class Designer
             ' Each pasted object is renamed and moved 50 px left, keeping its orderDesign. The
             ' copied list is emptied afterwards, so a second paste needs a new copy.
             pt = CType(pto, ptObject)
-            pt.name = "obj" & (lstDrawOject.Count + 1)
+            pt.name = NewName()
             pt.X1.X = pt.X1.X - 50
             pt.X2.X = pt.X2.X - 50
             lstSelDrawOject.Add(pt)
@@ -2010,7 +2128,7 @@ Public Class Designer
                 Dim pto As New ptObject
                 'Clone
                 pto = obj
-                pto.name = "obj" & (lstDrawOject.Count + 1)
+                pto.name = NewName()
                 pto.orderDesign = lstDrawOject.Count + 1
                 pto.X1.X = obj.X1.X - diff
                 pto.X2.X = obj.X2.X - diff
@@ -2040,7 +2158,7 @@ Public Class Designer
             ' -1 afterwards.
             Case Tipo_Object.Image
                 If Not source.imageBitmap Is Nothing Then
-                    ptObjectC.name = "obj" & (lstDrawOject.Count + 1)
+                    ptObjectC.name = NewName()
                     ptObjectC.orderDesign = lstDrawOject.Count + 1
                     ptObjectC.X1 = New Point(0, 0)
                     ptObjectC.bitmap = source.imageBitmap

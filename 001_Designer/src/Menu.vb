@@ -201,10 +201,12 @@ Public Class Menu
 
             tPanel.BackColor = backColor
 
-            For i = 0 To mmLabel.Length - 2
-                mmLabel(i).ForeColor = foreColor
-                mmLabel(i).BackColor = backColor
-
+            ' mmLabel holds only the last drop-down's items, so each drop-down's own are taken.
+            For i = 0 To mPanel.Length - 2
+                For Each item As Control In mPanel(i).Controls
+                    item.ForeColor = foreColor
+                    item.BackColor = backColor
+                Next
             Next
 
             For i = 0 To mPanel.Length - 2

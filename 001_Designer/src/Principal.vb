@@ -360,14 +360,15 @@ Public Class Principal
         Properties.Controls.Add(appLogo)
     End Sub
     ''' <summary>
-    ''' Re-lays out the toolbar buttons at Top 50 using the current form width; it does nothing
-    ''' before loading finishes.
+    ''' Re-lays out the toolbar buttons at Top FILL with the application font, using the current
+    ''' form width; it does nothing before loading finishes.
     ''' </summary>
     Private Sub ReOrder()
         If Not bActivated Then Exit Sub
         Dim i As Integer
         For i = 0 To arrCaption.Length - 1
-            arrButton(i).Top = 50
+            arrButton(i).Top = FILL
+            arrButton(i).Font = New Font(_appSettings.ApplicationFont.Name, _appSettings.ApplicationFont.Size)
             arrButton(i).Width = CInt(Me.Width / (arrButton.Length + 3))
             arrButton(i).Height = HEIGHT_BUTTON
             arrButton(i).Left = If(i = 0, FILL, arrButton(i - 1).Left + arrButton(i - 1).Width + FILL)
@@ -571,8 +572,13 @@ Public Class Principal
                     openFileDialog1.RestoreDirectory = True
                     If openFileDialog1.ShowDialog() = DialogResult.OK Then
                         Dim selectedFilePath = openFileDialog1.FileName
-                        imageBitmap = New System.Drawing.Bitmap(selectedFilePath)
-                        objDesigner.Update()
+                        ' A file that is not a picture is treated as a cancelled choice.
+                        Try
+                            imageBitmap = New System.Drawing.Bitmap(selectedFilePath)
+                            objDesigner.Update()
+                        Catch ex As ArgumentException
+                            nMode = NONE
+                        End Try
                     Else
                         nMode = NONE
                     End If
@@ -646,7 +652,7 @@ Public Class Principal
 
             If arrButton(0).BackColor <> _appSettings.MenuBackColor Or _
             arrButton(0).ForeColor <> _appSettings.MenuForeColor Then
-                For Each ctrl In PanelToolBar.Controls
+                For Each ctrl In panelToolBarDesign.Controls
                     If TypeOf ctrl Is CDButton Then
                         ctrl.updateIconsColor(_appSettings.MenuBackColor, _
                                               _appSettings.MenuForeColor)

@@ -173,7 +173,8 @@ Public Class Menu
             designer.Clear()
         End If
 
-        If Mid$(s, 1, 4) = "Save" Then
+        ' The two trailing spaces separate "Save  Ctrl+S" from "Save property".
+        If Mid$(s, 1, 6) = "Save  " Then
             designer.SalvaProgetto()
         End If
 
@@ -193,9 +194,12 @@ Public Class Menu
 
             tPanel.BackColor = backColor
 
-            For i As Integer = 0 To mmLabel.Length - 2
-                mmLabel(i).ForeColor = foreColor
-                mmLabel(i).BackColor = backColor
+            ' mmLabel holds only the last drop-down's items, so each drop-down's own are taken.
+            For i As Integer = 0 To mPanel.Length - 2
+                For Each item As Control In mPanel(i).Controls
+                    item.ForeColor = foreColor
+                    item.BackColor = backColor
+                Next
             Next
 
             For i As Integer = 0 To mPanel.Length - 2

@@ -298,9 +298,10 @@ Public Class Principal
     Private Sub ReOrder()
         If bActivated Then
             For i = 0 To arrCaption.Length - 1
-                ' After a reorder the tool buttons sit at 50, not at the 10 used when they were
-                ' first created.
-                arrButton(i).Top = 50
+                ' After a reorder the tool buttons sit at FILL, as when they were first created,
+                ' with the application font.
+                arrButton(i).Top = FILL
+                arrButton(i).Font = New Font(_appSettings.ApplicationFont.Name, _appSettings.ApplicationFont.Size)
                 arrButton(i).Width = Me.Width / (arrButton.Length + 3)
                 arrButton(i).Height = HEIGHT_BUTTON
                 arrButton(i).Left = If(i = 0, FILL, arrButton(i - 1).Left + arrButton(i - 1).Width + FILL)
@@ -506,8 +507,13 @@ Public Class Principal
                     nfile.RestoreDirectory = True
                     If nfile.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         fname = nfile.FileName
-                        imageBitmap = New Bitmap(fname)
-                        objValbeVan.Update()
+                        ' A file that is not a picture is treated as a cancelled choice.
+                        Try
+                            imageBitmap = New Bitmap(fname)
+                            objValbeVan.Update()
+                        Catch ex As ArgumentException
+                            nMode = NONE
+                        End Try
                     Else
                         ' Cancelling the file dialog leaves no active mode, so a click on the
                         ' canvas places nothing.
@@ -569,7 +575,7 @@ Public Class Principal
             End If
             If ((arrButton(0).BackColor <> _appSettings.MenuBackColor) Or (arrButton(0).ForeColor <> _appSettings.MenuForeColor)) Then
 
-                For Each tag As Object In ToolBarPan.Controls
+                For Each tag As Object In panelToolBarDesign.Controls
                     If (TypeOf tag Is CDButton) Then
                         tag.updateIconsColor(_appSettings.MenuBackColor, _appSettings.MenuForeColor)
                     End If

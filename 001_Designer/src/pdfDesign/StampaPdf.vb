@@ -17,11 +17,12 @@ Public Class StampaPdf
         panelStmpPdf.Controls.Remove(acrobat)
         acrobat.Dispose()
         acrobat = New Forms.WebBrowser
-        acrobat.Left = panelStmpPdf.Left
-        acrobat.Top = panelStmpPdf.Top + 150
+        ' The browser is the panel's child, so it is placed in the panel's own coordinates.
+        acrobat.Left = 0
+        acrobat.Top = 0
 
         acrobat.Width = panelStmpPdf.Width
-        acrobat.Height = panelStmpPdf.Height + 150
+        acrobat.Height = panelStmpPdf.Height
         acrobat.Visible = True
         acrobat.BringToFront()
 
