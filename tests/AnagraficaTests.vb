@@ -59,6 +59,8 @@ Public Class AnagraficaTests
     Public Sub SelectingARowFillsTheBoxes()
         grid.CurrentCell = grid(0, 1)
         Assert.Equal({"Anna", "Bianchi", "03/04/1985", "Via Po 2"}, boxes.Select(Function(t) t.Text))
+        grid.CurrentCell = grid(0, grid.Rows.Count - 1)
+        Assert.Equal({"", "", "", ""}, boxes.Select(Function(t) t.Text))
     End Sub
 
     <Fact>

@@ -131,6 +131,11 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub TheImageToolPlacesTheChosenPicture()
+        Dim notPicture As String = IO.Path.Combine(IO.Path.GetTempPath(), "notes.txt")
+        IO.File.WriteAllText(notPicture, "not a picture")
+        Answer(notPicture)
+        Tool(Principal.IIMAGE)
+        Assert.Empty(Drawing())
         Answer(IO.Path.Combine(CurDir(), "Buttons", "icons", "icona1.png"))
         Tool(Principal.IIMAGE)
         Dim image As ptObject = Drawing().Single()
@@ -234,6 +239,25 @@ Public Class DrawingTests
         Assert.Equal("0;0;0", colors._color)
         Click(colors.btnOK)
         Assert.Equal("0;255;0", colors._color)
+    End Sub
+
+    <Fact>
+    Public Sub ThePopupsDialogEditorsKeepTheValueWhenTheDialogIsClosed()
+        Tool(Principal.RECTANGLE) : Drag(p.Design, 40, 40, 140, 100)
+        Tool(Principal.SELECTION) : ClickAt(90, 70)
+        Mouse(p.Design, "OnMouseMove", 135, 38)
+        Dim grid As PPropertyGrid = All(Of PPropertyGrid)(p.Design).Single()
+        Dim item As Object = grid.SelectedGridItem
+        For Each editor As Drawing.Design.UITypeEditor In {New BrushPanel, New ColorsPanel, New clsFileDialog}
+            Dim t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If f.Modal Then t.Stop() : f.Close() : Exit For
+                                   Next
+                               End Sub
+            t.Start()
+            Assert.Equal("before", editor.EditValue(CType(item, ComponentModel.ITypeDescriptorContext), CType(item, IServiceProvider), "before"))
+        Next
     End Sub
 
     <Fact>

@@ -55,10 +55,13 @@ Public Class ValbeVanTests
 
     <Fact>
     Public Sub AGraphicsPictureDraggedWithTheMouseBecomesOneImageWhereDropped()
+        Dim notPicture As String = IO.Path.Combine(CurDir(), "graphics", "notes.txt")
+        IO.File.WriteAllText(notPicture, "not a picture")
         Dim p As Principal = Shown(New Principal)
+        IO.File.Delete(notPicture)
         Click(p.PropertiesPan.Controls.OfType(Of Button).Single(Function(b) b.Text.Trim = "Grafics"))
         Dim pic As PictureBox = All(Of PictureBox)(p.PropertiesPan).First()
-        Assert.NotNull(pic.Image)
+        Assert.All(All(Of PictureBox)(p.PropertiesPan), Sub(b) Assert.NotNull(b.Image))
         MouseDrag(pic.PointToScreen(New Point(40, 40)), p.DrawPan.PointToScreen(New Point(300, 200)))
         Dim image As ptObject = p.objValbeVan.lstDrawOject.Single()
         Assert.Equal(CInt(Tipo_Object.Image), image.draw)

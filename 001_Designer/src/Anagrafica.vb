@@ -194,14 +194,16 @@ Public Class Anagrafica
     End Sub
 
     Private Sub SelectItem(ByVal sender As Object, ByVal e As EventArgs)
+        ' An empty table has no current row; the empty new row's cells give empty boxes.
+        If dataGrid.CurrentRow Is Nothing Then Exit Sub
         For i As Integer = 0 To Me.arrCtrlTextBox.Length - 1 Step 1
             If arrCtrlTextBox(i) IsNot Nothing Then
                 ' Grid columns map to textboxes by position.
-                arrCtrlTextBox(i).Text = Me.dataGrid(i, dataGrid.CurrentRow.Index).Value.ToString()
+                arrCtrlTextBox(i).Text = Convert.ToString(Me.dataGrid(i, dataGrid.CurrentRow.Index).Value)
                 If i = 2 And Me.arrCtrlTextBox(i).Text.Trim().Length > 6 Then
-                    ' This keeps only the date part, for example "01/02/1990 00:00:00" becomes
-                    ' "01/02/1990".
-                    Me.arrCtrlTextBox(i).Text = Me.arrCtrlTextBox(i).Text.Substring(0, 10)
+                    ' This keeps only the date part, the text before the time, for example
+                    ' "01/02/1990 00:00:00" becomes "01/02/1990" and "1/2/1990 0:00:00" "1/2/1990".
+                    Me.arrCtrlTextBox(i).Text = Me.arrCtrlTextBox(i).Text.Split(" "c)(0)
                 End If
             End If
         Next

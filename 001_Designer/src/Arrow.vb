@@ -7,19 +7,21 @@ Public Class Arrow
     Sub ArrowEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
         If pt.brushBitmap <> Nothing Then
 
-            Dim bmp As New Bitmap(pt.brushBitmap)
-            Dim bmpBrush As New TextureBrush(bmp)
-            Dim p As New Pen(bmpBrush, pt.penSize)
-            p.DashStyle = ds
+            ' The picture, brush and pen are released after the line is drawn, which also frees
+            ' the picture file.
+            Using bmp As New Bitmap(pt.brushBitmap), bmpBrush As New TextureBrush(bmp), p As New Pen(bmpBrush, pt.penSize)
+                p.DashStyle = ds
 
-            p.EndCap = Drawing2D.LineCap.ArrowAnchor
-            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+                p.EndCap = Drawing2D.LineCap.ArrowAnchor
+                g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            End Using
 
         Else
-            Dim p As New Pen(pt.ForeColor, pt.penSize)
-            p.DashStyle = ds
-            p.EndCap = Drawing2D.LineCap.ArrowAnchor
-            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            Using p As New Pen(pt.ForeColor, pt.penSize)
+                p.DashStyle = ds
+                p.EndCap = Drawing2D.LineCap.ArrowAnchor
+                g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            End Using
         End If
 
     End Sub
@@ -27,20 +29,22 @@ Public Class Arrow
     Sub ArrowStartEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
         If pt.brushBitmap <> Nothing Then
 
-            Dim bmp As New Bitmap(pt.brushBitmap)
-            Dim bmpBrush As New TextureBrush(bmp)
-            Dim p As New Pen(bmpBrush, pt.penSize)
-            p.DashStyle = ds
-            p.StartCap = Drawing2D.LineCap.ArrowAnchor
-            p.EndCap = Drawing2D.LineCap.ArrowAnchor
-            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            ' The picture, brush and pen are released after the line is drawn, which also frees
+            ' the picture file.
+            Using bmp As New Bitmap(pt.brushBitmap), bmpBrush As New TextureBrush(bmp), p As New Pen(bmpBrush, pt.penSize)
+                p.DashStyle = ds
+                p.StartCap = Drawing2D.LineCap.ArrowAnchor
+                p.EndCap = Drawing2D.LineCap.ArrowAnchor
+                g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            End Using
 
         Else
-            Dim p As New Pen(pt.ForeColor, pt.penSize)
-            p.DashStyle = ds
-            p.StartCap = Drawing2D.LineCap.ArrowAnchor
-            p.EndCap = Drawing2D.LineCap.ArrowAnchor
-            g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            Using p As New Pen(pt.ForeColor, pt.penSize)
+                p.DashStyle = ds
+                p.StartCap = Drawing2D.LineCap.ArrowAnchor
+                p.EndCap = Drawing2D.LineCap.ArrowAnchor
+                g.DrawLine(p, pt.X1.X, pt.X1.Y, pt.X2.X, pt.X2.Y)
+            End Using
         End If
 
     End Sub

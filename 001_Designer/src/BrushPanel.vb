@@ -13,18 +13,18 @@ Public Class BrushPanel
     ''' </summary>
     Private frm As New frmBrushes()
     Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
-        If ((Not (context) Is Nothing) And (Not (context.Instance) Is Nothing) And (Not (provider) Is Nothing)) Then
+        If ((Not (context) Is Nothing) AndAlso (Not (context.Instance) Is Nothing) AndAlso (Not (provider) Is Nothing)) Then
             With frm
                 .StartPosition = FormStartPosition.CenterScreen
-                .ShowDialog()
-                value = ._bitmap
+                ' Only a chosen brush closes it with OK; a closed dialog keeps the value.
+                If .ShowDialog() = DialogResult.OK Then value = ._bitmap
             End With
         End If
         Return CStr(value)
     End Function
 
     Public Overloads Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
-        If Not (context Is Nothing) And Not (context.Instance Is Nothing) Then
+        If Not (context Is Nothing) AndAlso Not (context.Instance Is Nothing) Then
             ' Modal makes the property grid show an ellipsis button that calls EditValue.
             Return UITypeEditorEditStyle.Modal
         End If

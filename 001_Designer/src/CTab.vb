@@ -38,7 +38,12 @@ Public Class CTab
 
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        draw(_pen, _penHover, _drawBrushHover)
+        ' A selected tab keeps the look OnMouseLeave gives it.
+        If Not bSelected Then
+            draw(_pen, _penHover, _drawBrushHover)
+        Else
+            draw(_penHover, _pen, _drawBrush)
+        End If
     End Sub
 
     Protected Overrides Sub OnMouseHover(ByVal e As EventArgs)
@@ -66,13 +71,16 @@ Public Class CTab
             g.DrawLine(_pH, 1, j + 1, Me.Width - 2, j + 1)
         Next
         If Not bSelected Then
-            Dim _pT As New Pen(Color.Black)
-            ' Only unselected tabs get the black line at y = 33.
-            g.DrawLine(_pT, 1, 33, Me.Width - 3, 33)
+            Using _pT As New Pen(Color.Black)
+                ' Only unselected tabs get the black line at y = 33.
+                g.DrawLine(_pT, 1, 33, Me.Width - 3, 33)
+            End Using
         End If
         g.DrawString(scaption, _font, _d, New Point(5, Me.Height / 5))
 
-        CreateGraphics.DrawImage(bitmap, New Point(1, 1))
+        Using screen As Graphics = CreateGraphics()
+            screen.DrawImage(bitmap, New Point(1, 1))
+        End Using
     End Sub
 
     Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
@@ -93,10 +101,10 @@ Public Class CTab
         _backColor = bkColor
         _foreColor = frColor
         _font = fnt
-        _drawBrush = Nothing
-        _pen = Nothing
-        _drawBrushHover = Nothing
-        _penHover = Nothing
+        _drawBrush.Dispose()
+        _pen.Dispose()
+        _drawBrushHover.Dispose()
+        _penHover.Dispose()
 
         _drawBrush = New SolidBrush(_foreColor)
         _pen = New Pen(_backColor)

@@ -53,27 +53,27 @@ Public Class Calcolo
 
     ''' <summary>
     ''' Must run before the button is clicked, because the drawing uses lstBox, lstBox2 and
-    ''' chartCalcolo.
+    ''' chartCalcolo. The controls are the panel's children, placed in its own coordinates.
     ''' </summary>
     Public Sub CreateControls()
         lstBox = New ListBox()
-        lstBox.Left = panelCalcolo.Left + 10
-        lstBox.Top = panelCalcolo.Top + 10
+        lstBox.Left = 10
+        lstBox.Top = 10
         lstBox.Width = 200
         lstBox.Height = 300
         panelCalcolo.Controls.Add(lstBox)
 
         lstBox2 = New ListBox()
-        lstBox2.Left = panelCalcolo.Left + 10
-        lstBox2.Top = panelCalcolo.Top + 10 + lstBox.Height
+        lstBox2.Left = 10
+        lstBox2.Top = 10 + lstBox.Height
         lstBox2.Width = 200
         lstBox2.Height = 300
         panelCalcolo.Controls.Add(lstBox2)
 
 
         chartCalcolo = New Chart()
-        chartCalcolo.Left = panelCalcolo.Left + 20 + lstBox.Width
-        chartCalcolo.Top = panelCalcolo.Top + 10
+        chartCalcolo.Left = 20 + lstBox.Width
+        chartCalcolo.Top = 10
         chartCalcolo.Width = 400
         chartCalcolo.Height = 400
         ' Disegna_Grafico_2APPR plots the fitted curve as Series(2).
@@ -85,8 +85,8 @@ Public Class Calcolo
         panelCalcolo.Controls.Add(chartCalcolo)
 
         btnCalcolo = New Button()
-        btnCalcolo.Left = panelCalcolo.Left + lstBox.Width
-        btnCalcolo.Top = panelCalcolo.Top + 20 + lstBox.Height + lstBox2.Height
+        btnCalcolo.Left = lstBox.Width
+        btnCalcolo.Top = 20 + lstBox.Height + lstBox2.Height
         btnCalcolo.Width = 80
         btnCalcolo.Height = 40
         AddHandler btnCalcolo.Click, AddressOf btnCalcolo_click

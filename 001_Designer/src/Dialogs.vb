@@ -22,8 +22,8 @@ Public Class clsFileDialog
                 .ValidateNames = True
                 .CheckFileExists = True
                 .Filter = "Pictures (*.bmp;.*jpg) | *.bmp;*.jpg;"
-                .ShowDialog()
-                value = .FileName
+                ' A cancelled dialog keeps the value.
+                If .ShowDialog() = DialogResult.OK Then value = .FileName
             End With
         End If
         Return CType(value, String)
@@ -56,8 +56,8 @@ Public Class ColorsPanel
         If (context Is Nothing OrElse context.Instance Is Nothing OrElse provider Is Nothing) = False Then
             With frm
                 .StartPosition = FormStartPosition.CenterScreen
-                .ShowDialog()
-                value = ._color
+                ' Only Conferma closes it with OK; a cancelled dialog keeps the value.
+                If .ShowDialog() = DialogResult.OK Then value = ._color
             End With
         End If
         Return CType(value, String)

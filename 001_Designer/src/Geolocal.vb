@@ -49,8 +49,9 @@ Public Class Geolocal
         For i = 0 To arrLabels.Length - 2
 
             arrCtrlLabels(i) = New Label
-            arrCtrlLabels(i).Left = panelGeoloc.Left + 10
-            arrCtrlLabels(i).Top = panelGeoloc.Top + 10
+            ' The label is the panel's child, so it is placed in the panel's own coordinates.
+            arrCtrlLabels(i).Left = 10
+            arrCtrlLabels(i).Top = 10
             arrCtrlLabels(i).BringToFront()
             arrCtrlLabels(i).Visible = True
             arrCtrlLabels(i).Text = arrLabels(i)
@@ -142,6 +143,7 @@ Public Class Geolocal
         ' GPS tags: 1 latitude ref, 2 latitude, 3 longitude ref, 4 longitude.
         arrCtrlTextBox(LATITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(1), bmp.GetPropertyItem(2))
         arrCtrlTextBox(LOGITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(3), bmp.GetPropertyItem(4))
+        bmp.Dispose()
 
     End Sub
 

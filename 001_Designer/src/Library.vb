@@ -33,13 +33,14 @@ Public Class Library
 
         For Each _file As String In My.Computer.FileSystem.GetFiles(imageDirectory)
 
-            ' A file that fails to load still gets a PictureBox, placed with no image.
+            ' A file that fails to load gets no thumbnail and takes no place.
             On Error Resume Next
             pPicture = New PictureBox
 
             pPicture.Height = 80
             pPicture.Width = 80
             pPicture.Image = Bitmap.FromFile(_file)
+            If pPicture.Image Is Nothing Then Continue For
             pPicture.SizeMode = PictureBoxSizeMode.StretchImage
             pPicture.Top = 10 + (row) * (pPicture.Height + 10)
             pPicture.Left = 10 + (col) * (pPicture.Width + 10)

@@ -39,6 +39,8 @@ Public Class Stampa
         Dim reader As New StreamReader(stream)
         ' Read the contents into the local variable:
         documentContents = reader.ReadToEnd()
+        ' Closing the reader closes the stream and frees the file.
+        reader.Close()
         stringToPrint = documentContents
     End Sub
     Public Sub print_page(ByVal sender As Object, ByVal e As EventArgs)

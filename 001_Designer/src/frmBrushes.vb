@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Picks a brush texture: thumbnails of the pictures in the Brushes folder of the working
-''' directory. A click sets _bitmap to that file and closes the form; closing it otherwise leaves
-''' _bitmap as it was.
+''' directory. A click sets _bitmap to that file and closes the form with OK; closing it otherwise
+''' leaves _bitmap as it was.
 ''' </summary>
 Public Class frmBrushes
     Inherits Form
@@ -30,6 +30,6 @@ Public Class frmBrushes
 
     Private Sub Choose(ByVal sender As Object, ByVal e As EventArgs)
         _bitmap = CStr(CType(sender, PictureBox).Tag)
-        Close()
+        DialogResult = DialogResult.OK
     End Sub
 End Class

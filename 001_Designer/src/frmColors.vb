@@ -94,7 +94,8 @@ Public Class frmColors
 
         'PER I COLORI CI PENSA IL CHIAMANTE
         _color = sliderRed.getValue() & ";" & sliderGreen.getValue() & ";" & sliderBlue.getValue()
-        Me.Close()
+        ' OK tells the editor to take _color; setting it closes the dialog.
+        Me.DialogResult = DialogResult.OK
 
     End Sub
 

@@ -35,14 +35,15 @@ Public Class Library
         l = 0
 
         For Each f In My.Computer.FileSystem.GetFiles(imageDirectory)
-            ' A file that Image.FromFile cannot read does not stop the loop; execution carries on
-            ' with the next statement.
+            ' A file that Image.FromFile cannot read does not stop the loop; it gets no thumbnail
+            ' and the loop goes on with the next file.
             On Error Resume Next
             pPicture = New PictureBox
 
             pPicture.Height = 80
             pPicture.Width = 80
             pPicture.Image = Image.FromFile(f)
+            If pPicture.Image Is Nothing Then Continue For
             pPicture.SizeMode = PictureBoxSizeMode.StretchImage
 
             pPicture.Top = 10 + (l) * (pPicture.Height + 10)

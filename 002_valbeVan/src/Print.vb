@@ -58,6 +58,8 @@ Public Class Print
 
         ' Read the document contents and store them in the stringToPrint variable.
         documentContents = TextIn.ReadToEnd()
+        ' Closing the reader closes the stream and frees the file.
+        TextIn.Close()
         stringToPrint = documentContents
     End Sub
 

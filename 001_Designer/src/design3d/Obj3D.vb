@@ -48,14 +48,14 @@ Public Class Obj3D
 
     ''' <summary>
     ''' Stacks the controls top to bottom: NumericUpDown1, then NumericUpDown2 two pixels lower,
-    ''' then the GL view two pixels lower still. Positions come from PanParent.Left/Top, which are
-    ''' the panel's coordinates in its own parent.
+    ''' then the GL view two pixels lower still. They are PanParent's children, so they start at
+    ''' its own top-left corner.
     ''' </summary>
     Public Sub CreaterControl()
 
         NumericUpDown1 = New NumericUpDown()
-        NumericUpDown1.Left = PanParent.Left
-        NumericUpDown1.Top = PanParent.Top
+        NumericUpDown1.Left = 0
+        NumericUpDown1.Top = 0
         NumericUpDown1.Width = 100
         ' Angle in degrees for the rotation about Z, limited to -50..300.
         NumericUpDown1.Minimum = -50
@@ -65,14 +65,14 @@ Public Class Obj3D
 
         ' Keeps the default NumericUpDown range of 0 to 100 degrees for the rotation about Y.
         NumericUpDown2 = New NumericUpDown()
-        NumericUpDown2.Left = PanParent.Left
+        NumericUpDown2.Left = 0
         NumericUpDown2.Top = NumericUpDown1.Bottom + 2
         NumericUpDown2.Width = 100
         AddHandler NumericUpDown2.ValueChanged, AddressOf NumericUpDown2_ValueChanged
         PanParent.Controls.Add(NumericUpDown2)
 
         openGl = New GLControl()
-        openGl.Left = PanParent.Left
+        openGl.Left = 0
         openGl.Top = NumericUpDown2.Bottom + 2
         openGl.Width = PanParent.Width
         openGl.Height = PanParent.Height
@@ -143,6 +143,7 @@ Public Class Obj3D
         GL.Vertex2(-1, -1)
         GL.Vertex2(-1, 1)
         GL.Vertex2(1, 1)
+        GL.[End]()
         GL.Flush()
 
 
@@ -155,12 +156,18 @@ Public Class Obj3D
         GL.Vertex2(-1, -1)
         GL.Vertex2(-1, 1)
         GL.Vertex2(1, 1)
+        GL.[End]()
         GL.Flush()
 
-        ' Each call uploads the bitmap again under a newly generated texture id.
+        ' Each call uploads the bitmap again under a newly generated texture id, deleted once
+        ' drawn.
         If bitmap IsNot Nothing Then
-            DrawImage(LoadTexture(bitmap))
+            Dim texture As Integer = LoadTexture(bitmap)
+            DrawImage(texture)
+            GL.DeleteTexture(texture)
         End If
+        ' The control is double-buffered: what was drawn shows once the buffers are swapped.
+        openGl.SwapBuffers()
 
     End Sub
 
@@ -177,13 +184,14 @@ Public Class Obj3D
         GL.GenTextures(1, id)
         GL.BindTexture(TextureTarget.Texture2D, id)
 
-        ' Locks the whole bitmap read-only; Scan0 points at the top row.
+        ' Locks the whole bitmap read-only; Scan0 points at the top row, each pixel stored blue,
+        ' green, red, then a fourth byte.
         Dim bmp_data As BitmapData = bitmap.LockBits( _
             New Rectangle(0, 0, bitmap.Width, bitmap.Height), _
             ImageLockMode.ReadOnly, _
             System.Drawing.Imaging.PixelFormat.Format32bppRgb)
 
-        GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgba, bmp_data.Width, bmp_data.Height, 0, OpenTK.Graphics.OpenGL.PixelFormat.Rgba, PixelType.UnsignedByte, bmp_data.Scan0)
+        GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgba, bmp_data.Width, bmp_data.Height, 0, OpenTK.Graphics.OpenGL.PixelFormat.Bgra, PixelType.UnsignedByte, bmp_data.Scan0)
 
         ' Must come after TexImage2D, because Scan0 points at the pixel data only while the bits
         ' are locked.
@@ -242,7 +250,7 @@ Public Class Obj3D
             GL.Vertex3(0.0F, 0.0F, 10.0F)
             GL.[End]()
 
-            GL.Enable(CType(BeginMode.LineStrip, EnableCap))
+            GL.Enable(EnableCap.LineStipple)
             GL.LineStipple(1, CShort(20))
             GL.Begin(BeginMode.Lines)
             GL.Color3(0.0F, 1.0F, 0.0F)
@@ -258,7 +266,7 @@ Public Class Obj3D
             GL.Vertex3(0.0F, 0.0F, -10.0F)
             GL.[End]()
 
-            GL.Disable(CType(BeginMode.LineStrip, EnableCap))
+            GL.Disable(EnableCap.LineStipple)
 
             ' front face
             GL.Begin(BeginMode.Polygon)
