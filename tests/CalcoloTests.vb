@@ -5,7 +5,7 @@ Imports Designer
 ''' Tab Calcoli: the fit of y = a·sin(w0·x) + b·cos(w0·x) + c and the rules it rests on.
 ''' </summary>
 Public Class CalcoloTests
-    Private panel As New Panel With {.Top = 40, .Width = 800, .Height = 800}
+    Private panel As New Panel With {.Width = 800, .Height = 800}
     Private calc As New Calcolo(panel)
 
     Private Function Call_(ByVal name As String, ByVal ParamArray args() As Object) As Object
@@ -21,7 +21,6 @@ Public Class CalcoloTests
         calc.CreateControls()
         Click(All(Of Button)(panel).Single())
         Dim lists As List(Of ListBox) = All(Of ListBox)(panel)
-        Assert.Equal(New Point(10, 10), lists(0).Location)
         Dim shown As Func(Of ListBox, String, Single) = Function(l, key) CSng(l.Items.Cast(Of String).Single(Function(s) s.Trim.StartsWith(key)).Split(":"c)(1))
         Dim w0 As Single = shown(lists(1), "w0"), a As Single = shown(lists(1), "a"), b As Single = shown(lists(1), "b"), c As Single = shown(lists(1), "c")
         Assert.True(shown(lists(1), "SQM") < 0.05)

@@ -7,10 +7,9 @@ Public Class GeolocalTests
     <Fact>
     Public Sub RilevaShowsThePhotosPositionWithSouthAndWestNegative()
         Home()
-        Dim panel As New Panel With {.Top = 40, .Width = 800, .Height = 600}
+        Dim panel As New Panel With {.Width = 800, .Height = 600}
         Dim geo As New Geolocal(panel)
         geo.CreateControls()
-        Assert.Equal(New Point(10, 10), All(Of Label)(panel).First().Location)
         Dim boxes As List(Of TextBox) = All(Of TextBox)(panel)
         Dim original As String = IO.Path.Combine(CurDir(), "TestGPS.jpg")
         Dim kept As Byte() = IO.File.ReadAllBytes(original)

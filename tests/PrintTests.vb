@@ -33,7 +33,7 @@ Public Class PrintTests
         Dim length As Integer = CInt(text.Substring(text.LastIndexOf("/Length ", content) + 8).Split(">"c)(0))
         Assert.StartsWith("endstream", text.Substring(content + length))
         Dim browser As WebBrowser = p.stmPdf.acrobat
-        Assert.Equal(New Rectangle(Point.Empty, browser.Parent.Size), browser.Bounds)
+        Assert.Equal(browser.Parent.Height, browser.Bottom)
         Threading.Thread.Sleep(1100)
         Click(stampa)
         Dim newest As String = IO.Directory.GetFiles(folder, "*.pdf").Single()

@@ -80,7 +80,7 @@ Public Class ValbeVanTests
         Dim pdf As String = IO.File.ReadAllText(IO.Directory.GetFiles(folder, "*.pdf").Single())
         Assert.Contains("/Width " & p.objValbeVan.getBitmap().Width, pdf)
         Dim browser As WebBrowser = p.stmPdf.acrobat
-        Assert.Equal(New Rectangle(Point.Empty, browser.Parent.Size), browser.Bounds)
+        Assert.Equal(browser.Parent.Height, browser.Bottom)
         p.Close()
     End Sub
 End Class

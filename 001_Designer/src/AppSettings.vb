@@ -210,10 +210,9 @@ System.ComponentModel.DesignOnly(False)> _
                     End If
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "FontSize" Then
                         ' FontSize is used only when FontName came earlier in the file, as
-                        ' SalvaSetting writes them. CInt rounds the stored size, so a saved
-                        ' 8.25 is read back as 8.
+                        ' SalvaSetting writes them. A fractional size such as 8.25 is kept.
                         If scoutFontName <> "" Then
-                            ApplicationFont = New Drawing.Font(scoutFontName, CInt(xmlr.ReadElementString))
+                            ApplicationFont = New Drawing.Font(scoutFontName, CSng(xmlr.ReadElementString))
                         End If
                         _read = True
                     End If

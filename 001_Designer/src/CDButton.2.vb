@@ -192,6 +192,7 @@ Partial Public Class CDButton
                 sferaPath.StartFigure()
                 sferaPath.AddLine(apoint.X1.X + CInt((apoint.X2.X - apoint.X1.X) / 2), apoint.X2.Y + CInt((apoint.X2.Y - apoint.X1.Y) / 2), apoint.X2.X, apoint.X2.Y)
                 g.DrawPath(IIf(bSelected, _pH, _penGray), sferaPath)
+                sferaPath.Dispose()
 
             Case 8
                 drawMenuIcon(ICON_CURVE, _p, _pH)
@@ -215,7 +216,9 @@ Partial Public Class CDButton
                 drawMenuIcon(ICON_CUBE, _p, _pH)
         End Select
         ' Copied at (0,0) through CreateGraphics rather than the paint event's Graphics.
-        CreateGraphics.DrawImage(bitmap, New Point(0, 0))
+        Using screen As Graphics = CreateGraphics()
+            screen.DrawImage(bitmap, New Point(0, 0))
+        End Using
     End Sub
 
     Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
@@ -226,6 +229,7 @@ Partial Public Class CDButton
         Else
             Me.Parent.Parent.Controls.Remove(toolTip)
         End If
+        If toolTip IsNot Nothing Then toolTip.Dispose()
         toolTip = Nothing
     End Sub
 
@@ -239,8 +243,8 @@ Partial Public Class CDButton
 
         _backColor = bkColor
         _foreColor = frColor
-        _pen = Nothing
-        _penHover = Nothing
+        _pen.Dispose()
+        _penHover.Dispose()
 
         _pen = New Pen(_backColor)
         _penHover = New Pen(_foreColor)

@@ -53,27 +53,27 @@ Public Class Calcolo
 
     ''' <summary>
     ''' Must run before the button is clicked, because the drawing uses lstBox, lstBox2 and
-    ''' chartCalcolo. The controls are the panel's children, placed in its own coordinates.
+    ''' chartCalcolo.
     ''' </summary>
     Public Sub CreateControls()
         lstBox = New ListBox()
-        lstBox.Left = 10
-        lstBox.Top = 10
+        lstBox.Left = panelCalcolo.Left + 10
+        lstBox.Top = panelCalcolo.Top + 10
         lstBox.Width = 200
         lstBox.Height = 300
         panelCalcolo.Controls.Add(lstBox)
 
         lstBox2 = New ListBox()
-        lstBox2.Left = 10
-        lstBox2.Top = 10 + lstBox.Height
+        lstBox2.Left = panelCalcolo.Left + 10
+        lstBox2.Top = panelCalcolo.Top + 10 + lstBox.Height
         lstBox2.Width = 200
         lstBox2.Height = 300
         panelCalcolo.Controls.Add(lstBox2)
 
 
         chartCalcolo = New Chart()
-        chartCalcolo.Left = 20 + lstBox.Width
-        chartCalcolo.Top = 10
+        chartCalcolo.Left = panelCalcolo.Left + 20 + lstBox.Width
+        chartCalcolo.Top = panelCalcolo.Top + 10
         chartCalcolo.Width = 400
         chartCalcolo.Height = 400
         ' Disegna_Grafico_2APPR plots the fitted curve as Series(2).
@@ -85,8 +85,8 @@ Public Class Calcolo
         panelCalcolo.Controls.Add(chartCalcolo)
 
         btnCalcolo = New Button()
-        btnCalcolo.Left = lstBox.Width
-        btnCalcolo.Top = 20 + lstBox.Height + lstBox2.Height
+        btnCalcolo.Left = panelCalcolo.Left + lstBox.Width
+        btnCalcolo.Top = panelCalcolo.Top + 20 + lstBox.Height + lstBox2.Height
         btnCalcolo.Width = 80
         btnCalcolo.Height = 40
         AddHandler btnCalcolo.Click, AddressOf btnCalcolo_click
@@ -95,9 +95,12 @@ Public Class Calcolo
 
     Private Sub btnCalcolo_click(ByVal sender As Object, ByVal e As EventArgs)
         ' Order matters: Affina_Err_Min fills OutPut_1APP and OutPut_2APP, which the drawing
-        ' reads. Drawing first would show the zeros the arrays start with.
+        ' reads. Drawing first would show the zeros the arrays start with. The button is off
+        ' meanwhile, so a click during the refinement does not start it again inside itself.
+        btnCalcolo.Enabled = False
         Affina_Err_Min(1)
         Disegna_Grafico_2APPR()
+        btnCalcolo.Enabled = True
     End Sub
 
     '-------------------------------
@@ -503,20 +506,20 @@ Public Class Calcolo
 
         inc_w0 = 10
 
-        ' w0_min is fixed once, but w0_max is recomputed every pass from the current best w0.
-        ' Example: best w0 = 0.86, Stepper = 1, xmin = 1 gives a first range of -1.86 to 1.86 in
-        ' steps of 0.1.
-        w0_min = -(Out_Affinamento(w0_index) + Stepper) / xmin
+        ' w0_min is fixed once, but w0_max is recomputed every pass from the current best w0,
+        ' taken without its sign so the range never runs backwards. Example: best w0 = 0.86 (or
+        ' -0.86), Stepper = 1, xmin = 1 gives a first range of -1.86 to 1.86 in steps of 0.1.
+        w0_min = -(Math.Abs(Out_Affinamento(w0_index)) + Stepper) / xmin
         xmin = 1
 
 
         Do
-            ' Lets the form process messages during the long refinement, including a new click on
-            ' the button, which would start the calculation again inside this loop.
+            ' Lets the form process messages during the long refinement; the button is off until
+            ' it ends.
             Application.DoEvents()
 
             'Primo For: scansiona il vettore alla ricerca di un minimo
-            w0_max = (Out_Affinamento(w0_index) + Stepper) / xmin
+            w0_max = (Math.Abs(Out_Affinamento(w0_index)) + Stepper) / xmin
             inc_xmin = Stepper / inc_w0
 
             For w0 = w0_min To w0_max Step inc_xmin

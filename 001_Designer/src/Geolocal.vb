@@ -49,9 +49,8 @@ Public Class Geolocal
         For i = 0 To arrLabels.Length - 2
 
             arrCtrlLabels(i) = New Label
-            ' The label is the panel's child, so it is placed in the panel's own coordinates.
-            arrCtrlLabels(i).Left = 10
-            arrCtrlLabels(i).Top = 10
+            arrCtrlLabels(i).Left = panelGeoloc.Left + 10
+            arrCtrlLabels(i).Top = panelGeoloc.Top + 10
             arrCtrlLabels(i).BringToFront()
             arrCtrlLabels(i).Visible = True
             arrCtrlLabels(i).Text = arrLabels(i)

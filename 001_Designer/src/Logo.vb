@@ -38,7 +38,9 @@ Public Class Logo
 
         Next
 
-        CreateGraphics.DrawImage(bmp, New Point(5, Height - 120))
+        Using screen As Graphics = CreateGraphics()
+            screen.DrawImage(bmp, New Point(5, Height - 120))
+        End Using
 
     End Sub
 

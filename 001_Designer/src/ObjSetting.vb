@@ -179,7 +179,7 @@ Public Class ObjSetting
 BrowsableAttribute(True), _
 ReadOnlyAttribute(False), _
 BindableAttribute(False), _
-DefaultValueAttribute("_______________"), _
+DefaultValueAttribute("______________________"), _
 DesignOnlyAttribute(False), _
 DescriptionAttribute("PenStyle")> _
    Public Property PenStyle() As String

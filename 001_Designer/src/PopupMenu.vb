@@ -34,6 +34,8 @@ Public Class PopupMenu
             'Distruzione
             propertyGrid = Nothing
             par.Controls.Remove(panMenu)
+            ' Disposing the panel also disposes the grid on it.
+            panMenu.Dispose()
             panMenu = Nothing
         End If
         Return obj

@@ -177,12 +177,16 @@ Public Class SliderDesigner
         Next i
         key = icon.Split(";")
         'draw the line steps
-        g.DrawLine(New Pen(clrCursor), 5, CSng(bm.Height / 2), bm.Width - 42, CSng(bm.Height / 2))
+        Using linePen As New Pen(clrCursor)
+            g.DrawLine(linePen, 5, CSng(bm.Height / 2), bm.Width - 42, CSng(bm.Height / 2))
+        End Using
 
 
         'draw the slider cursor 
         g.FillRectangle(brushFill, New Rectangle(stepSlider + 6, bm.Height / 2 - 8, 8, bm.Height / 2 - 2))
         ' The bitmap is reused and copied to the panel on every draw.
-        pPanel.CreateGraphics.DrawImage(bm, New Point(0, 0))
+        Using screen As Graphics = pPanel.CreateGraphics()
+            screen.DrawImage(bm, New Point(0, 0))
+        End Using
     End Sub
 End Class

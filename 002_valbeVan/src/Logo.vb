@@ -33,6 +33,8 @@ Public Class Logo
             End If
         Next
 
-        CreateGraphics.DrawImage(bmp, New Point(5, Me.Height - 120))
+        Using screen As Graphics = CreateGraphics()
+            screen.DrawImage(bmp, New Point(5, Me.Height - 120))
+        End Using
     End Sub
 End Class

@@ -174,7 +174,7 @@ Public Class ObjSetting
 
     <System.ComponentModel.TypeConverterAttribute(GetType(PenStyleList)), _
    System.ComponentModel.Category("Draw"), _
-   System.ComponentModel.DefaultValueAttribute("_______________"), _
+   System.ComponentModel.DefaultValueAttribute("______________________"), _
    System.ComponentModel.Description("PenStyle"), _
    System.ComponentModel.Browsable(True), _
    System.ComponentModel.ReadOnlyAttribute(False), _

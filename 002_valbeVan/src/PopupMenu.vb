@@ -33,6 +33,8 @@ Public Class PopupMenu
         If Not panMenu Is Nothing Then
             propertyGrid = Nothing
             par.Controls.Remove(panMenu)
+            ' Disposing the panel also disposes the grid on it.
+            panMenu.Dispose()
             panMenu = Nothing
         End If
         Return pt

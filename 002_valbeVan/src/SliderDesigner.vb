@@ -196,9 +196,13 @@ Public Class SliderDesigner
 
         px = icon.Split(";")
         ' The track stops at width-42, leaving room for the icon.
-        g.DrawLine(New Pen(clrCursor), 5, CType(bm.Height / 2, System.Int32), bm.Width - 42, CType(bm.Height / 2, System.Int32))
+        Using linePen As New Pen(clrCursor)
+            g.DrawLine(linePen, 5, CType(bm.Height / 2, System.Int32), bm.Width - 42, CType(bm.Height / 2, System.Int32))
+        End Using
         g.FillRectangle(brushFill, New Rectangle(stepSlider + 6, CType(bm.Height / 2 - 8, System.Int32), 8, CType(bm.Height / 2 - 2, System.Int32)))
         ' Drawn straight to the screen and not kept, so Paint has to call draw again.
-        pPanel.CreateGraphics.DrawImage(bm, New Point(0, 0))
+        Using screen As Graphics = pPanel.CreateGraphics()
+            screen.DrawImage(bm, New Point(0, 0))
+        End Using
     End Sub
 End Class

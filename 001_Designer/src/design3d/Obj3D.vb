@@ -48,14 +48,14 @@ Public Class Obj3D
 
     ''' <summary>
     ''' Stacks the controls top to bottom: NumericUpDown1, then NumericUpDown2 two pixels lower,
-    ''' then the GL view two pixels lower still. They are PanParent's children, so they start at
-    ''' its own top-left corner.
+    ''' then the GL view two pixels lower still. Positions come from PanParent.Left/Top, which are
+    ''' the panel's coordinates in its own parent.
     ''' </summary>
     Public Sub CreaterControl()
 
         NumericUpDown1 = New NumericUpDown()
-        NumericUpDown1.Left = 0
-        NumericUpDown1.Top = 0
+        NumericUpDown1.Left = PanParent.Left
+        NumericUpDown1.Top = PanParent.Top
         NumericUpDown1.Width = 100
         ' Angle in degrees for the rotation about Z, limited to -50..300.
         NumericUpDown1.Minimum = -50
@@ -65,14 +65,14 @@ Public Class Obj3D
 
         ' Keeps the default NumericUpDown range of 0 to 100 degrees for the rotation about Y.
         NumericUpDown2 = New NumericUpDown()
-        NumericUpDown2.Left = 0
+        NumericUpDown2.Left = PanParent.Left
         NumericUpDown2.Top = NumericUpDown1.Bottom + 2
         NumericUpDown2.Width = 100
         AddHandler NumericUpDown2.ValueChanged, AddressOf NumericUpDown2_ValueChanged
         PanParent.Controls.Add(NumericUpDown2)
 
         openGl = New GLControl()
-        openGl.Left = 0
+        openGl.Left = PanParent.Left
         openGl.Top = NumericUpDown2.Bottom + 2
         openGl.Width = PanParent.Width
         openGl.Height = PanParent.Height

@@ -17,12 +17,12 @@ Public Class StampaPdf
         panelStmpPdf.Controls.Remove(acrobat)
         acrobat.Dispose()
         acrobat = New Forms.WebBrowser
-        ' The browser is the panel's child, so it is placed in the panel's own coordinates.
-        acrobat.Left = 0
-        acrobat.Top = 0
+        acrobat.Left = panelStmpPdf.Left
+        acrobat.Top = panelStmpPdf.Top + 150
 
         acrobat.Width = panelStmpPdf.Width
-        acrobat.Height = panelStmpPdf.Height
+        ' The browser ends at the panel's bottom edge, so none of it is clipped.
+        acrobat.Height = panelStmpPdf.Height - acrobat.Top
         acrobat.Visible = True
         acrobat.BringToFront()
 

@@ -23,11 +23,11 @@ Public Class PrintPdf
         acrobat.Dispose()
 
         acrobat = New WebBrowser
-        ' The browser is the panel's child, so it is placed in the panel's own coordinates.
-        acrobat.Left = 0
-        acrobat.Top = 0
+        acrobat.Left = panelStmpPdf.Left
+        acrobat.Top = panelStmpPdf.Top + 150
         acrobat.Width = panelStmpPdf.Width
-        acrobat.Height = panelStmpPdf.Height
+        ' The browser ends at the panel's bottom edge, so none of it is clipped.
+        acrobat.Height = panelStmpPdf.Height - acrobat.Top
         acrobat.Visible = True
         acrobat.BringToFront()
         acrobat.Dock = DockStyle.None
