@@ -86,7 +86,8 @@ Module Ui
 End Module
 
 ''' <summary>
-''' Answers the next file dialog a job opens: types the file name and confirms.
+''' Answers the next file dialog a job opens: types the file name and confirms. Stopping the
+''' timer it returns drops the answer when no dialog came.
 ''' </summary>
 Module Dialogs
     Function Answer(ByVal path As String) As Timer
