@@ -29,25 +29,25 @@ Partial Public Class CDButton
     Private Sub drawMenuIcon(ByVal icon As Integer, ByVal _pH As Pen, ByVal _p As Pen)
         Dim tok() As String
         Select Case icon
-            Case 0
+            Case ICON_SECHIO
                 tok = PaintSechio.Split(CChar(";"))
-            Case 1
+            Case ICON_TEXT
                 tok = PaintText.Split(CChar(";"))
-            Case 2
+            Case ICON_DELETE
                 tok = PaintDelete.Split(CChar(";"))
-            Case 3
+            Case ICON_EXIT
                 tok = PaintExit.Split(CChar(";"))
-            Case 4
+            Case ICON_IIMAGE
                 tok = PaintImage.Split(CChar(";"))
-            Case 5
+            Case ICON_CLEAR
                 tok = PaintClear.Split(CChar(";"))
-            Case 6
+            Case ICON_GRID
                 tok = PaintGrid.Split(CChar(";"))
-            Case 7
+            Case ICON_PASTE
                 tok = PaintPaste.Split(CChar(";"))
-            Case 8 'icon=>copy
+            Case ICON_COPY
                 tok = PaintCopy.Split(CChar(";"))
-            Case 9 'icon=>selection
+            Case ICON_SELECTION
                 tok = PaintSelection.Split(CChar(";"))
             Case ICON_ZOOM_M
                 tok = PaintZoomM.Split(CChar(";"))
@@ -57,15 +57,15 @@ Partial Public Class CDButton
                 tok = PaintCurve.Split(CChar(";"))
             Case ICON_OK
                 tok = PaintOK.Split(CChar(";"))
-            Case 16
+            Case ICON_CANCEL
                 tok = PaintCancel.Split(CChar(";"))
-            Case 17
+            Case ICON_ARROW
                 tok = PaintArrow.Split(CChar(";"))
-            Case 18
+            Case ICON_ARROWSE
                 tok = PaintArrowSE.Split(CChar(";"))
-            Case 19
+            Case ICON_PEN
                 tok = PaintPen.Split(CChar(";"))
-            Case 20
+            Case ICON_CUBE
                 tok = PaintCube.Split(CChar(";"))
         End Select
 
@@ -75,7 +75,7 @@ Partial Public Class CDButton
         ' Icons 10 to 13, 15 and 16 keep their stored colours. For the others, pixels with all
         ' three channels below 40 take _pH's colour when selected and _p's otherwise, so the icon
         ' follows the theme.
-        If icon = ICON_RUOTA_LEFT Or icon = ICON_RUOTA_RIGHT Or icon = ICON_ZOOM_M Or icon = ICON_ZOOM_P Or icon = ICON_OK Or icon = 16 Then
+        If icon = ICON_RUOTA_LEFT Or icon = ICON_RUOTA_RIGHT Or icon = ICON_ZOOM_M Or icon = ICON_ZOOM_P Or icon = ICON_OK Or icon = ICON_CANCEL Then
             ' Length-2 skips the empty token after the trailing ';'.
             For t1 = 0 To tok.Length - 2
                 t = tok(t1).Split(",")
@@ -100,7 +100,7 @@ Partial Public Class CDButton
         ' character, e.g. "Copy" gives 40. Height is 15.
         toolTip = New Label
         toolTip.Width = Len(sText) * 10
-        toolTip.Height = ICON_OK
+        toolTip.Height = 15
         toolTip.BackColor = Color.FromArgb(255, 255, 192)
         toolTip.Visible = True
         toolTip.Text = sText
@@ -116,8 +116,8 @@ Partial Public Class CDButton
         Else
             Me.Parent.Parent.Controls.Add(toolTip)
         End If
-        ' Buttons with TabIndex 18, 19 or 20 keep their look on hover.
-        If Me.TabIndex <> ICON_ARROWSE And Me.TabIndex <> ICON_PEN And Me.TabIndex <> ICON_CUBE Then
+        ' The zoom and exit buttons keep their look on hover.
+        If Me.TabIndex <> Principal.ZOOM_M And Me.TabIndex <> Principal.ZOOM_P And Me.TabIndex <> Principal.EXIT_APP Then
             draw(_pen, _penHover)
         End If
 
@@ -125,9 +125,9 @@ Partial Public Class CDButton
 
     Private Sub draw(ByVal _p As Pen, ByVal _pH As Pen)
 
-        ' TabIndex 19 and 18 are forced to selected on every draw, so SetSelected(False) does not
+        ' The zoom buttons are forced to selected on every draw, so SetSelected(False) does not
         ' last for them.
-        If Me.TabIndex = ICON_PEN Or Me.TabIndex = ICON_ARROWSE Then
+        If Me.TabIndex = Principal.ZOOM_P Or Me.TabIndex = Principal.ZOOM_M Then
             bSelected = True
         End If
 
@@ -135,30 +135,30 @@ Partial Public Class CDButton
         ' the foreground and the background colour.
         g.Clear(IIf(bSelected, _p.Color, _pH.Color))
         ' TabIndex picks the icon. The numbers do not match the icon numbers, e.g. TabIndex 16
-        ' draws icon 1.
+        ' draws ICON_TEXT.
         Select Case Me.TabIndex
             Case 16
-                drawMenuIcon(1, _p, _pH)
+                drawMenuIcon(ICON_TEXT, _p, _pH)
             Case 17
-                drawMenuIcon(6, _p, _pH)
+                drawMenuIcon(ICON_GRID, _p, _pH)
             Case 15
-                drawMenuIcon(4, _p, _pH)
+                drawMenuIcon(ICON_IIMAGE, _p, _pH)
             Case 14
-                drawMenuIcon(2, _p, _pH)
+                drawMenuIcon(ICON_DELETE, _p, _pH)
             Case 13
-                drawMenuIcon(7, _p, _pH)
+                drawMenuIcon(ICON_PASTE, _p, _pH)
             Case 12
-                drawMenuIcon(8, _p, _pH)
+                drawMenuIcon(ICON_COPY, _p, _pH)
             Case 0
-                drawMenuIcon(5, _p, _pH)
+                drawMenuIcon(ICON_CLEAR, _p, _pH)
             Case 11
-                drawMenuIcon(9, _p, _pH)
+                drawMenuIcon(ICON_SELECTION, _p, _pH)
             Case 5
                 ' Shapes are inset by a fifth of the size, e.g. a 30×30 button gets a rectangle at
                 ' (6,6) sized 18×18.
                 g.DrawRectangle(IIf(bSelected, _pH, _penGray), New Rectangle(CInt(Me.Width / 5), CInt(Me.Height / 5), CInt(Me.Width - ((Me.Width / 5) * 2)), CInt(Me.Height - ((Me.Height / 5) * 2))))
             Case 10
-                drawMenuIcon(0, _p, _pH)
+                drawMenuIcon(ICON_SECHIO, _p, _pH)
             Case 1
                 g.DrawLine(IIf(bSelected, _pH, _penGray), CInt(Me.Width / 5), CInt(Me.Height / 5), CInt(Me.Width - ((Me.Width / 5) * 2)), CInt(Me.Height - (Me.Height / 5)))
             Case 7
@@ -172,11 +172,11 @@ Partial Public Class CDButton
                 Dim apoint As New ptObject
                 apoint.X1 = New Point(5, 10)
                 apoint.X2 = New Point(27, 22)
-                ' golden = 22/3 → 7. The circle is 7×7 at (12,12), the sides run at x = 5 and x =
-                ' 27 from y 10 to 22, and the roof and base peak at (16,4) and (16,28).
-                Dim golden As Integer = (apoint.X2.X - apoint.X1.X) / 3
+                ' diameterCircle = 22/3 → 7. The circle is 7×7 at (12,12), the sides run at x = 5 and
+                ' x = 27 from y 10 to 22, and the roof and base peak at (16,4) and (16,28).
+                Dim diameterCircle As Integer = (apoint.X2.X - apoint.X1.X) / 3
                 Dim sferaPath As New System.Drawing.Drawing2D.GraphicsPath
-                sferaPath.AddEllipse(apoint.X1.X + CInt((apoint.X2.X - apoint.X1.X) / 2) - CInt(golden / 2), apoint.X1.Y + CInt((apoint.X2.Y - apoint.X1.Y) / 2) - CInt(golden / 2), golden, golden)
+                sferaPath.AddEllipse(apoint.X1.X + CInt((apoint.X2.X - apoint.X1.X) / 2) - CInt(diameterCircle / 2), apoint.X1.Y + CInt((apoint.X2.Y - apoint.X1.Y) / 2) - CInt(diameterCircle / 2), diameterCircle, diameterCircle)
                 ' StartFigure keeps each line a separate figure, so the path does not join it to
                 ' the previous end point.
                 sferaPath.StartFigure()
@@ -201,11 +201,11 @@ Partial Public Class CDButton
             Case 19
                 drawMenuIcon(ICON_ZOOM_P, _p, _pH)
             Case 20
-                drawMenuIcon(3, _p, _pH)
+                drawMenuIcon(ICON_EXIT, _p, _pH)
             Case 21
                 drawMenuIcon(ICON_OK, _p, _pH)
             Case 22
-                drawMenuIcon(16, _p, _pH)
+                drawMenuIcon(ICON_CANCEL, _p, _pH)
             Case 2
                 drawMenuIcon(ICON_ARROW, _p, _pH)
             Case 3
