@@ -65,7 +65,7 @@ Public Class DesignerStartTests
         Mouse(p.Design, "OnMouseMove", 135, 38)
         Dim grid As PPropertyGrid = All(Of PPropertyGrid)(p.Design).Single()
         Edit(grid, "ForeColor", Color.Red)
-        Assert.Equal(Color.Red, p.objDesigner.lstDrawOject.Single().ForeColor)
+        Assert.Equal(Color.Red, p.objDesigner.lstDrawObject.Single().ForeColor)
         Assert.Equal(Color.Red.ToArgb, p.objDesigner.getBitmap().GetPixel(40, 88).ToArgb)
         p.Close()
     End Sub

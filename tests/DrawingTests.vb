@@ -11,7 +11,7 @@ Public Class DrawingTests
     End Sub
 
     Private Function Drawing() As List(Of ptObject)
-        Return p.objDesigner.lstDrawOject
+        Return p.objDesigner.lstDrawObject
     End Function
 
     Private Sub ClickAt(ByVal x As Integer, ByVal y As Integer)
@@ -53,7 +53,7 @@ Public Class DrawingTests
         Tool(Principal.RECTANGLE) : Drag(p.Design, 40, 40, 140, 100)
         Tool(Principal.SELECTION)
         ClickAt(90, 70)
-        Assert.Equal("obj1", p.objDesigner.lstSelDrawOject.Single().name)
+        Assert.Equal("obj1", p.objDesigner.lstSelDrawObject.Single().name)
         Drag(p.Design, 90, 70, 110, 90)
         Assert.Equal(New Point(50, 50), Drawing().Single().X1)
         Mouse(p.Design, "OnMouseMove", 155, 83)
@@ -63,7 +63,7 @@ Public Class DrawingTests
         ClickAt(55, 55)
         Assert.Equal(5.0F, Drawing().Single().rotation)
         Key(p.Design, Keys.Escape)
-        Assert.Empty(p.objDesigner.lstSelDrawOject)
+        Assert.Empty(p.objDesigner.lstSelDrawObject)
     End Sub
 
     <Fact>
@@ -175,7 +175,7 @@ Public Class DrawingTests
         Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(110, 30).ToArgb)
         Assert.NotEqual(p._designSettings.DesignBackColor.ToArgb, canvas.GetPixel(reopened.X1.X + 10, reopened.X1.Y + 5).ToArgb)
         Tool(Principal.SELECTION) : ClickAt(405, 45)
-        Assert.Equal("Ciao", p.objDesigner.lstSelDrawOject.Single().text)
+        Assert.Equal("Ciao", p.objDesigner.lstSelDrawObject.Single().text)
     End Sub
 
     <Fact>
@@ -185,7 +185,7 @@ Public Class DrawingTests
         Tool(Principal.RECTANGLE) : Drag(p.Design, 300, 40, 360, 80)
         Tool(Principal.SELECTION)
         Drag(p.Design, 20, 20, 200, 100)
-        Assert.Equal({"obj1", "obj2"}, p.objDesigner.lstSelDrawOject.Select(Function(o) o.name).OrderBy(Function(n) n))
+        Assert.Equal({"obj1", "obj2"}, p.objDesigner.lstSelDrawObject.Select(Function(o) o.name).OrderBy(Function(n) n))
     End Sub
 
     <Fact>
@@ -193,9 +193,9 @@ Public Class DrawingTests
         Tool(Principal.RECTANGLE) : Drag(p.Design, 140, 100, 40, 40)
         Tool(Principal.SELECTION)
         ClickAt(200, 200)
-        Assert.Empty(p.objDesigner.lstSelDrawOject)
+        Assert.Empty(p.objDesigner.lstSelDrawObject)
         ClickAt(60, 60)
-        Assert.Single(p.objDesigner.lstSelDrawOject)
+        Assert.Single(p.objDesigner.lstSelDrawObject)
     End Sub
 
     <Fact>
@@ -224,7 +224,7 @@ Public Class DrawingTests
         ClickAt(400, 300)
         Assert.Empty(All(Of PPropertyGrid)(p.Design))
         Assert.Equal(14, Drawing().Single().dCube)
-        Assert.Equal(14, p.objDesigner.lstSelDrawOject.Single().dCube)
+        Assert.Equal(14, p.objDesigner.lstSelDrawObject.Single().dCube)
     End Sub
 
 

@@ -52,7 +52,7 @@ Public Class Anagrafica
         dataNascita = value
     End Sub
 
-    Public Function getInidirizzo() As String
+    Public Function getIndirizzo() As String
         Return indirizzo
     End Function
 

@@ -156,7 +156,7 @@ System.ComponentModel.DesignOnly(False)> _
     Public Sub Load() Implements ISettings.Load
         Dim reader As TextReader
         Dim notFound As Boolean = False
-        Dim scoutFontName As String = ""
+        Dim fontName As String = ""
 
         Try
             ' This reader only checks that the file can be opened. The XML itself is parsed
@@ -205,14 +205,14 @@ System.ComponentModel.DesignOnly(False)> _
                         _read = True
                     End If
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "FontName" Then
-                        scoutFontName = xmlr.ReadElementString
+                        fontName = xmlr.ReadElementString
                         _read = True
                     End If
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "FontSize" Then
                         ' FontSize is used only when FontName came earlier in the file, as
                         ' SalvaSetting writes them. A fractional size such as 8.25 is kept.
-                        If scoutFontName <> "" Then
-                            ApplicationFont = New Drawing.Font(scoutFontName, CSng(xmlr.ReadElementString))
+                        If fontName <> "" Then
+                            ApplicationFont = New Drawing.Font(fontName, CSng(xmlr.ReadElementString))
                         End If
                         _read = True
                     End If

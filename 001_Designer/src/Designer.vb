@@ -16,17 +16,17 @@ Public Class Designer
     Private penSelMenu As New Pen(Principal.colorMenuCursor)
     Public ptObjectC As ptObject
     Public objResize As ptObject   'Oggetto da ridimensionare
-    Public lstDrawOject As New List(Of ptObject)    ' Collezione oggetti da disegnare
-    Public lstRedoDrawOject As New List(Of ptObject)  'Collezione oggetti eliminati 
+    Public lstDrawObject As New List(Of ptObject)    ' Collezione oggetti da disegnare
+    Public lstRedoDrawObject As New List(Of ptObject)  'Collezione oggetti eliminati 
     ''' <summary>
     ''' Preview objects live for one frame: Draw paints this list and then clears it.
     ''' </summary>
-    Public lstTempDrawOject As New ArrayList    'Collezione temporanea oggetti da disegnare
-    Public lstSelDrawOject As New List(Of ptObject)
-    Public lstCopiedSelDrawOject As New ArrayList
+    Public lstTempDrawObject As New ArrayList    'Collezione temporanea oggetti da disegnare
+    Public lstSelDrawObject As New List(Of ptObject)
+    Public lstCopiedSelDrawObject As New ArrayList
 
-    Public lstCurveDrawOject As New ArrayList  ' punti che compongono una curva
-    Private lstSelUpdDrawOject As New ArrayList  'Collezione temporanea selezione oggetti
+    Public lstCurveDrawObject As New ArrayList  ' punti che compongono una curva
+    Private lstSelUpdDrawObject As New ArrayList  'Collezione temporanea selezione oggetti
     Private ptSelAll As Point ' punto iniziale rettangolo di selezione
     Private ptSelAllF As Point  ' punto finale rettangolo di selezione
     Private bInSelect As Boolean
@@ -109,8 +109,8 @@ Public Class Designer
     '---------------------------------------------------------------------
     Private Sub Rotate(ByVal left As Boolean)
         Dim s As Integer = 72
-        If lstSelDrawOject.Count > 0 Then
-            For Each obj As ptObject In lstSelDrawOject
+        If lstSelDrawObject.Count > 0 Then
+            For Each obj As ptObject In lstSelDrawObject
                 Select Case obj.draw
                     Case Tipo_Object.singleLine
                         Dim k = 1
@@ -144,38 +144,38 @@ Public Class Designer
                         ' because moving on through a List(Of T) after changing it throws
                         ' InvalidOperationException. The same pattern recurs wherever a stored
                         ' entry is replaced.
-                        For Each pt As ptObject In lstDrawOject
+                        For Each pt As ptObject In lstDrawObject
                             If pt.name = obj.name Then
-                                lstDrawOject.Remove(pt)
+                                lstDrawObject.Remove(pt)
                                 Exit For
                             End If
                         Next
                     Case Tipo_Object.Image
                         obj.rotation = IIf(left, obj.rotation + 3, obj.rotation - 3)
                         drawImageRot(obj)
-                        For Each pt As ptObject In lstDrawOject
+                        For Each pt As ptObject In lstDrawObject
                             If pt.name = obj.name Then
-                                lstDrawOject.Remove(pt)
+                                lstDrawObject.Remove(pt)
                                 Exit For
                             End If
                         Next
                     Case Else
-                        For Each pt As ptObject In lstDrawOject
+                        For Each pt As ptObject In lstDrawObject
                             If pt.name = obj.name Then
-                                lstDrawOject.Remove(pt)
+                                lstDrawObject.Remove(pt)
                                 Exit For
                             End If
                         Next
                 End Select
 
-                lstDrawOject.Add(obj)
-                lstTempDrawOject.Add(obj)
+                lstDrawObject.Add(obj)
+                lstTempDrawObject.Add(obj)
 
             Next
 
 
-            lstSelDrawOject.Clear()
-            For Each obj As ptObject In lstTempDrawOject
+            lstSelDrawObject.Clear()
+            For Each obj As ptObject In lstTempDrawObject
                 AddSelectionObject(obj)
             Next
 
@@ -308,7 +308,7 @@ Public Class Designer
         ' The comparisons are strict, so a click exactly on an edge matches nothing. The first
         ' object in list order containing the point wins. No scroll offset is added because
         ' ptFill already includes it.
-        For Each pt As ptObject In lstDrawOject
+        For Each pt As ptObject In lstDrawObject
             If (ptClicked.X > pt.X1.X And ptClicked.Y > pt.X1.Y And ptClicked.Y < pt.X2.Y And ptClicked.X < pt.X2.X) Or
                 (ptClicked.X > pt.X1.X And ptClicked.Y < pt.X1.Y And ptClicked.Y > pt.X2.Y And ptClicked.X < pt.X2.X) Or
                 (ptClicked.X < pt.X1.X And ptClicked.Y < pt.X1.Y And ptClicked.Y > pt.X2.Y And ptClicked.X > pt.X2.X) Or
@@ -393,7 +393,7 @@ Public Class Designer
 
         ' Handles appear only when exactly one object is selected, the same condition
         ' MouseMove checks before testing their zones.
-        If lstSelDrawOject.Count = 1 Then
+        If lstSelDrawObject.Count = 1 Then
             penSelMenu.DashStyle = Drawing2D.DashStyle.Solid
             ' A 10x10 square centered on the top-right corner. Hovering over X2.X-10..X2.X and
             ' X1.Y±10 opens poMenu.
@@ -422,7 +422,7 @@ Public Class Designer
 
     Private Sub DrawRotateObjectLeft(ByRef pt As ptObject, Optional IsText As Boolean = False)
 
-        If lstSelDrawOject.Count = 1 Then
+        If lstSelDrawObject.Count = 1 Then
 
             Dim bitmap As New Bitmap(25, 21)
             Dim values() As String
@@ -449,7 +449,7 @@ Public Class Designer
 
     Private Sub DrawRotateObjectRight(ByRef pt As ptObject, Optional IsText As Boolean = False)
 
-        If lstSelDrawOject.Count = 1 Then
+        If lstSelDrawObject.Count = 1 Then
 
             Dim bitmap As New Bitmap(25, 21)
             Dim values() As String
@@ -472,7 +472,7 @@ Public Class Designer
     End Sub
 
     Public Function getObjCount() As Integer
-        Return lstDrawOject.Count
+        Return lstDrawObject.Count
     End Function
 
     Private Sub DrawCurve(ByVal pt As ptObject)
@@ -812,26 +812,26 @@ Public Class Designer
         ' Ordering by bringToFront puts False first, so flagged objects are painted later and
         ' appear on top. The stable sort keeps list order within each group, so an object
         ' replaced by remove-and-add moves to the top of its group.
-        lstDrawOject = (From i As ptObject In lstDrawOject Select i Order By i.bringToFront).ToList
-        lstSelDrawOject = (From i As ptObject In lstSelDrawOject Select i Order By i.bringToFront).ToList
-        ' When nMode is 14, every selected object moves from lstDrawOject into
-        ' lstRedoDrawOject, matched by name, where Ctrl+Z can bring it back. The mode then
+        lstDrawObject = (From i As ptObject In lstDrawObject Select i Order By i.bringToFront).ToList
+        lstSelDrawObject = (From i As ptObject In lstSelDrawObject Select i Order By i.bringToFront).ToList
+        ' When nMode is 14, every selected object moves from lstDrawObject into
+        ' lstRedoDrawObject, matched by name, where Ctrl+Z can bring it back. The mode then
         ' returns to selection.
         If source.nMode = 14 Then
             source.nMode = Tipo_Object.selection
-            For Each pt As ptObject In lstSelDrawOject
-                For Each pto As ptObject In lstDrawOject
+            For Each pt As ptObject In lstSelDrawObject
+                For Each pto As ptObject In lstDrawObject
                     If pto.name = pt.name Then
-                        lstDrawOject.Remove(pto)
-                        lstRedoDrawOject.Add(pto)
+                        lstDrawObject.Remove(pto)
+                        lstRedoDrawObject.Add(pto)
                         Exit For
                     End If
                 Next
             Next
-            lstSelDrawOject.Clear()
+            lstSelDrawObject.Clear()
 
         End If
-        For Each pt As ptObject In lstDrawOject
+        For Each pt As ptObject In lstDrawObject
 
 
             ' RotateTransform turns g about the bitmap origin by pt.rotation degrees, not
@@ -880,7 +880,7 @@ Public Class Designer
         Next
 
         'Draw object in temp
-        For Each pt In lstTempDrawOject
+        For Each pt In lstTempDrawObject
             If pt.rotation <> 0 And Not pt.draw = Tipo_Object.Image Then
                 g.RotateTransform(CSng(pt.rotation))
             End If
@@ -916,7 +916,7 @@ Public Class Designer
 
         ' Selected objects are painted a second time, over the main pass, followed by their
         ' frame and handles.
-        For Each pt As ptObject In lstSelDrawOject
+        For Each pt As ptObject In lstSelDrawObject
             ' rotate image ha già il rotation transform
             If pt.rotation <> 0 And Not pt.draw = Tipo_Object.Image Then
                 g.RotateTransform(pt.rotation)
@@ -961,13 +961,13 @@ Public Class Designer
         Next
 
         ' Curve Cursor wait dblclick
-        If lstCurveDrawOject.Count <> 0 Then
+        If lstCurveDrawObject.Count <> 0 Then
             Dim myPen As Pen = New Pen(source._designSettings.DesignForeColor)
             myPen.MiterLimit = 0
 
             Dim points As New List(Of PointF)
             ' Check duplicate 
-            For Each pt In lstCurveDrawOject
+            For Each pt In lstCurveDrawObject
                 Dim bPt As Boolean = False
                 For Each pts As PointF In points
                     If pts.X = pt.X And pts.Y = pt.Y Then
@@ -1001,7 +1001,7 @@ Public Class Designer
 
         ' MouseMove adds preview objects again before each redraw, so clearing here leaves
         ' only the latest preview.
-        lstTempDrawOject.Clear()
+        lstTempDrawObject.Clear()
         ' A Point compared with Nothing means Point.Empty, so a fill click at canvas (0,0) is
         ' ignored. ptFill is reset afterwards, so each click fills only once.
         If source.nMode = Tipo_Object.paintBucket And Not ptFill = Nothing Then
@@ -1026,13 +1026,13 @@ Public Class Designer
 
                 ' The filled object is removed and re-added carrying the new fill colors and
                 ' texture, which moves it to the end of its bringToFront group.
-                lstDrawOject.Remove(ptFillR)
+                lstDrawObject.Remove(ptFillR)
 
                 ptFillR.FillColor = source._designSettings.DesignFillColor
                 ptFillR.FillColor2 = source._designSettings.DesignFillColor2
                 ptFillR.brushBitmap = source._designSettings.DesignBitmap
 
-                lstDrawOject.Add(ptFillR)
+                lstDrawObject.Add(ptFillR)
             End If
 
 
@@ -1140,15 +1140,15 @@ Public Class Designer
         End If
     End Sub
 
-    Public Sub ZooomP()
+    Public Sub ZoomP()
         ' Each press scales the current view by 1%, compounding: ten presses give 1.01^10 ≈
-        ' 1.105. ZooomM's 0.99 is not an exact inverse, so one press of each leaves 1.01 ×
+        ' 1.105. ZoomM's 0.99 is not an exact inverse, so one press of each leaves 1.01 ×
         ' 0.99 = 0.9999.
         gmatrix.Scale(1.01, 1.01)
         Draw()
 
     End Sub
-    Public Sub ZooomM()
+    Public Sub ZoomM()
         gmatrix.Scale(0.99, 0.99)
         Draw()
 
@@ -1163,10 +1163,10 @@ Public Class Designer
                     ' Ctrl+Z restores the deleted object with the highest orderDesign, one per
                     ' press. Exit For right after Remove keeps the loop from going on over the
                     ' changed list.
-                    lstRedoDrawOject = (From i As ptObject In lstRedoDrawOject Select i Order By i.orderDesign Descending).ToList
-                    For Each pt As ptObject In lstRedoDrawOject
-                        lstDrawOject.Add(pt)
-                        lstRedoDrawOject.Remove(pt)
+                    lstRedoDrawObject = (From i As ptObject In lstRedoDrawObject Select i Order By i.orderDesign Descending).ToList
+                    For Each pt As ptObject In lstRedoDrawObject
+                        lstDrawObject.Add(pt)
+                        lstRedoDrawObject.Remove(pt)
                         Draw()
                         Exit For
                     Next
@@ -1179,14 +1179,14 @@ Public Class Designer
             Case Keys.K
                 gmatrix.RotateAt(10, New Point((source.ClientSize.Width / 2), (source.ClientSize.Height / 2)))
             Case Keys.Add
-                ZooomP()
+                ZoomP()
             Case Keys.Subtract
-                ZooomM()
+                ZoomM()
             Case Keys.Space
                 gmatrix.Reset()
             Case Keys.Delete
                 ' Delete only switches the mode; nothing is removed in this method.
-                source.nMode = Tipo_Object.delition
+                source.nMode = Tipo_Object.deletion
             Case Keys.ControlKey
                 ctrlKey = True
             Case Keys.Escape
@@ -1205,7 +1205,7 @@ Public Class Designer
                 ' px gives X2.X = X1.X + 100.
                 Dim ptCopy As ptObject = poMenu.DestroyPopupMenu
                 If ptCopy.name IsNot Nothing Then
-                    lstSelDrawOject.Clear()
+                    lstSelDrawObject.Clear()
                     If ptCopy.draw = Tipo_Object.labelText Then
                         If ptCopy.directionText = "Vertical" Then
                             ptCopy.X2.X = ptCopy.X1.X + (ptCopy.font.GetHeight() * 3) / 2
@@ -1213,7 +1213,7 @@ Public Class Designer
                             ptCopy.X2.X = ptCopy.X1.X + MeasureDisplayStringWidth(ptCopy.text, ptCopy.font) + 10
                         End If
                     End If
-                    lstSelDrawOject.Add(ptCopy)
+                    lstSelDrawObject.Add(ptCopy)
                     Draw()
                 End If
             End If
@@ -1234,12 +1234,12 @@ Public Class Designer
             ' False sorts before True. The hit tests below therefore reach first the objects
             ' Draw paints last, on top. The sort is stable, so order within each group is
             ' kept.
-            lstDrawOject = (From i As ptObject In lstDrawOject Select i Order By Not i.bringToFront).ToList
+            lstDrawObject = (From i As ptObject In lstDrawObject Select i Order By Not i.bringToFront).ToList
 
             If source.nMode = Tipo_Object.selection Then
                 ' Seleziona e ridimensiona un solo oggetto => primo elemento
-                If lstSelDrawOject.Count = 1 Then
-                    Dim pt As ptObject = lstSelDrawOject.Item(0)
+                If lstSelDrawObject.Count = 1 Then
+                    Dim pt As ptObject = lstSelDrawObject.Item(0)
                     ' This is the 25x25 zone at X1, shifted by rotation*10 like the frame. A
                     ' click raises rotation by 5 only while it is below 180, so stepping from
                     ' 0 stops at 180.
@@ -1248,12 +1248,12 @@ Public Class Designer
                             pt.rotation += 5
                             ' The stored entry with pt's name is replaced by pt, and the
                             ' selection is reset to it.
-                            For Each pto As ptObject In lstDrawOject
+                            For Each pto As ptObject In lstDrawObject
                                 If pto.name = pt.name Then
-                                    lstDrawOject.Remove(pto)
-                                    lstSelDrawOject.Clear()
-                                    lstDrawOject.Add(pt)
-                                    lstSelDrawOject.Add(pt)
+                                    lstDrawObject.Remove(pto)
+                                    lstSelDrawObject.Clear()
+                                    lstDrawObject.Add(pt)
+                                    lstSelDrawObject.Add(pt)
 
                                     Draw()
                                     Return
@@ -1267,12 +1267,12 @@ Public Class Designer
                             If pt.rotation < 0 Then
                                 pt.rotation = 0
                             End If
-                            For Each pto As ptObject In lstDrawOject
+                            For Each pto As ptObject In lstDrawObject
                                 If pto.name = pt.name Then
-                                    lstDrawOject.Remove(pto)
-                                    lstSelDrawOject.Clear()
-                                    lstDrawOject.Add(pt)
-                                    lstSelDrawOject.Add(pt)
+                                    lstDrawObject.Remove(pto)
+                                    lstSelDrawObject.Clear()
+                                    lstDrawObject.Add(pt)
+                                    lstSelDrawObject.Add(pt)
 
                                     Draw()
                                     Return
@@ -1286,7 +1286,7 @@ Public Class Designer
 
                 ' Clicks add to the selection without clearing it, and AddSelectionObject
                 ' skips names already selected. Only the first hit is taken.
-                For Each pt As ptObject In lstDrawOject
+                For Each pt As ptObject In lstDrawObject
                     If InRegion(e, pt) Then
                         AddSelectionObject(pt)
                         Draw()
@@ -1296,12 +1296,12 @@ Public Class Designer
 
                 ' Nothing was hit and nothing is selected, so a rubber band starts at the
                 ' click point, in canvas coordinates.
-                If lstSelDrawOject.Count = 0 Then
+                If lstSelDrawObject.Count = 0 Then
                     bInSelect = True
                     ptSelAll = New Point(e.Location.X + HscrollX, e.Location.Y + VscrollY)
                     oldLocation.X = 0
 
-                    For Each pt As ptObject In lstDrawOject
+                    For Each pt As ptObject In lstDrawObject
                         If InRegion(e, pt) Then
                             AddSelectionObject(pt)
                         End If
@@ -1318,7 +1318,7 @@ Public Class Designer
                 ptObjectC.X1.X = e.Location.X + HscrollX
                 ptObjectC.X1.Y = e.Location.Y + VscrollY
                 ptObjectC.name = NewName()
-                ptObjectC.orderDesign = lstDrawOject.Count + 1
+                ptObjectC.orderDesign = lstDrawObject.Count + 1
                 ptObjectC.dCube = 50
                 ' The first click in text mode shows the box at the click point; a click while
                 ' the box is visible commits the text instead.
@@ -1345,7 +1345,7 @@ Public Class Designer
                 ' Each left click adds one curve vertex; any other button ends the curve
                 ' through FinalizeCurveDraw.
                 If source.nMode = Tipo_Object.Curve Then
-                    lstCurveDrawOject.Add(New PointF(e.Location.X + HscrollX, e.Location.Y + VscrollY))
+                    lstCurveDrawObject.Add(New PointF(e.Location.X + HscrollX, e.Location.Y + VscrollY))
                 End If
 
                 Draw()
@@ -1363,9 +1363,9 @@ Public Class Designer
         If source.nMode = Tipo_Object.Curve And Not bFinalizeDrawCurve Then
             Dim ptCurve As New ptObject
             ptCurve.name = NewName()
-            ptCurve.orderDesign = lstDrawOject.Count + 1
+            ptCurve.orderDesign = lstDrawObject.Count + 1
             ptCurve.lstPtCurve = New ArrayList
-            For Each pt In lstCurveDrawOject
+            For Each pt In lstCurveDrawObject
                 ' Points with an X or Y of exactly 0 are dropped, matching calcolaMinMaxCurve,
                 ' which uses 0 to mean "not yet set".
                 If Not (pt.X = 0 Or pt.Y = 0) Then
@@ -1384,8 +1384,8 @@ Public Class Designer
 
             calcolaMinMaxCurve(ptCurve)
 
-            lstDrawOject.Add(ptCurve)
-            lstCurveDrawOject.Clear()
+            lstDrawObject.Add(ptCurve)
+            lstCurveDrawObject.Clear()
             Draw()
             bFinalizeDrawCurve = True
         End If
@@ -1403,7 +1403,7 @@ Public Class Designer
             ' during the drag, so objects stay selected if the band shrinks.
             If bMouseDown And Not ptSelAll = Nothing And bInSelect Then
                 ptSelAllF = New Point(e.Location.X + HscrollX, e.Location.Y + VscrollY)
-                For Each pt As ptObject In lstDrawOject
+                For Each pt As ptObject In lstDrawObject
                     If pt.draw = Tipo_Object.Curve Then
                         calcolaMinMaxCurve(pt)
                         If ptSelAll.X < pt.X1.X And ptSelAllF.X > pt.X2.X And ptSelAll.Y < pt.X1.Y And ptSelAllF.Y > pt.X2.Y Then
@@ -1419,13 +1419,13 @@ Public Class Designer
                 Return
             End If
 
-            If lstSelDrawOject.Count = 1 And source.nMode = Tipo_Object.selection And Not bMouseDown Then
+            If lstSelDrawObject.Count = 1 And source.nMode = Tipo_Object.selection And Not bMouseDown Then
 
                 ' Resize flags are cleared on every hover and at most one is set below,
                 ' because each zone returns on a match. The menu zone is tested first.
                 source.ResetResize() ' Non sta facendo resize
 
-                Dim pt As ptObject = lstSelDrawOject.Item(0)
+                Dim pt As ptObject = lstSelDrawObject.Item(0)
                 ' Non-curves are left as they are, since their lstPtCurve is Nothing.
                 calcolaMinMaxCurve(pt) ' Recupera max/min point
                 ' se non è un curve ode è un oggetto premuto setta il cursore
@@ -1497,18 +1497,18 @@ Public Class Designer
                     End If
 
                     ' During the drag the resized object is kept only in the selection and
-                    ' preview lists; MouseUp adds it back to lstDrawOject. The Return skips
+                    ' preview lists; MouseUp adds it back to lstDrawObject. The Return skips
                     ' the move code below.
-                    For Each pt As ptObject In lstDrawOject
+                    For Each pt As ptObject In lstDrawObject
                         If pt.name = objResize.name Then
-                            lstDrawOject.Remove(pt)
+                            lstDrawObject.Remove(pt)
                             Exit For
                         End If
                     Next
                     If objResize.name IsNot Nothing Then
-                        lstSelDrawOject.Clear()
-                        lstSelDrawOject.Add(objResize)
-                        lstTempDrawOject.Add(objResize)
+                        lstSelDrawObject.Clear()
+                        lstSelDrawObject.Add(objResize)
+                        lstTempDrawObject.Add(objResize)
                     End If
                     Draw()
                     Return
@@ -1541,7 +1541,7 @@ Public Class Designer
                     ptObjectC = Nothing
                     source.Cursor = New Cursor("Pen.cur")
                     ptObjectC.name = NewName()
-                    ptObjectC.orderDesign = lstDrawOject.Count + 1
+                    ptObjectC.orderDesign = lstDrawObject.Count + 1
                     ptObjectC.X1.X = e.Location.X + HscrollX
                     ptObjectC.X1.Y = e.Location.Y + VscrollY
                     ptObjectC.X2.X = e.Location.X + HscrollX
@@ -1554,7 +1554,7 @@ Public Class Designer
                     ptObjectC.FillColor2 = source._designSettings.DesignFillColor2
                     ptObjectC.penStyle = "______________________"
                     ptObjectC.draw = source.nMode
-                    lstDrawOject.Add(ptObjectC)
+                    lstDrawObject.Add(ptObjectC)
                 ElseIf source.nMode > 0 And source.nMode < Tipo_Object.paintBucket And ptObjectC.name IsNot Nothing Then
                     source.Cursor = New Cursor("Pen.cur")
                     ptObjectC.X2.X = e.Location.X + HscrollX
@@ -1568,7 +1568,7 @@ Public Class Designer
                     ptObjectC.penStyle = "______________________"
                     ptObjectC.brushBitmap = source._designSettings.DesignBitmap
                     ptObjectC.draw = source.nMode
-                    lstTempDrawOject.Add(ptObjectC)
+                    lstTempDrawObject.Add(ptObjectC)
                 End If
                 Draw()
 
@@ -1656,7 +1656,7 @@ Public Class Designer
     End Sub
 
     Public Sub deselectAll()
-        lstSelDrawOject.Clear()
+        lstSelDrawObject.Clear()
         Draw()
     End Sub
 
@@ -1673,7 +1673,7 @@ Public Class Designer
         If Not Trim(editText.Text) = "" Then
 
             ptObjectC.name = NewName()
-            ptObjectC.orderDesign = lstDrawOject.Count + 1
+            ptObjectC.orderDesign = lstDrawObject.Count + 1
             ptObjectC.text = editText.Text
             ptObjectC.text.Trim()
             ptObjectC.draw = Tipo_Object.labelText
@@ -1694,7 +1694,7 @@ Public Class Designer
             Else
                 ptObjectC.X2.X = ptObjectC.X1.X + ptObjectC.font.Size * Len(ptObjectC.text) + 10
             End If
-            lstDrawOject.Add(ptObjectC)
+            lstDrawObject.Add(ptObjectC)
             editText.Visible = False
             source.Design.Select()
         Else
@@ -1743,19 +1743,19 @@ Public Class Designer
             ptObjectC.bringToFront = True
 
             ptObjectC.name = NewName()
-            ptObjectC.orderDesign = lstDrawOject.Count + 1
-            lstDrawOject.Add(ptObjectC)
+            ptObjectC.orderDesign = lstDrawObject.Count + 1
+            lstDrawObject.Add(ptObjectC)
             ptObjectC = Nothing
         Else
             If source.IsInResize() Then
-                For Each pt As ptObject In lstDrawOject
+                For Each pt As ptObject In lstDrawObject
                     If pt.name = objResize.name Then
-                        lstDrawOject.Remove(pt)
+                        lstDrawObject.Remove(pt)
                         Exit For
                     End If
                 Next
                 If objResize.name IsNot Nothing Then
-                    lstDrawOject.Add(objResize)
+                    lstDrawObject.Add(objResize)
                 End If
                 ' Clearing the name stops MouseMove's resize branch, which requires a named
                 ' objResize.
@@ -1801,7 +1801,7 @@ Public Class Designer
             ' Each object is written as a flat run of elements with no wrapper, ending with
             ' PenLineColor, which LoadProject treats as the end of a record. Curve points are
             ' written as "x y" pairs separated by ";", colours as ARGB numbers.
-            For Each pt As ptObject In lstDrawOject
+            For Each pt As ptObject In lstDrawObject
                 If pt.penLine Is Nothing Then
                     pt.penLine = New Pen(Color.Black)
                 End If
@@ -1878,7 +1878,7 @@ Public Class Designer
             ' node after the end tag, and the loop's own Read then steps past that node. In an
             ' unindented file that node would be the next element, and it would be skipped.
             While (reader.Read())
-                Dim flag As Boolean = False
+                Dim _read As Boolean = False
                 If reader.NodeType = XmlNodeType.Element Then
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "name" Then
@@ -1891,27 +1891,27 @@ Public Class Designer
                         pt.brightness = 1.2F
                         pt.contrast = 1.0
                         pt.gamma = 1.0
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "draw" Then
                         pt.draw = CInt(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "X1X" Then
                         x1x = CInt(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "X1Y" Then
                         x1y = CInt(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "X2X" Then
                         x2x = CInt(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "X2Y" Then
@@ -1921,7 +1921,7 @@ Public Class Designer
                         ' value left from the previous object is used.
                         pt.X1 = New Point(x1x, x1y)
                         pt.X2 = New Point(x2x, x2y)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "Bitmap" Then
@@ -1931,23 +1931,23 @@ Public Class Designer
                             ' bitmap exists.
                             pt.bitmap = New Bitmap(p)
                         End If
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "text" Then
                         pt.text = reader.ReadElementString
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "font" Then
                         Dim p As String = reader.ReadElementString
                         If Not p = "" Then pt.font = New FontConverter().ConvertFromInvariantString(p)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "directionText" Then
                         pt.directionText = reader.ReadElementString
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "curve" Then
@@ -1958,62 +1958,62 @@ Public Class Designer
                                 pt.lstPtCurve.Add(New PointF(CSng(c.Split(" "c)(0)), CSng(c.Split(" "c)(1))))
                             Next
                         End If
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "ForeColor" Then
                         pt.ForeColor = Color.FromArgb(CInt(reader.ReadElementString))
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "FillColor" Then
                         pt.FillColor = Color.FromArgb(CInt(reader.ReadElementString))
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "FillColor2" Then
                         pt.FillColor2 = Color.FromArgb(CInt(reader.ReadElementString))
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "brushBitmap" Then
                         pt.brushBitmap = reader.ReadElementString
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "penSize" Then
                         pt.penSize = CSng(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "penStyle" Then
                         pt.penStyle = reader.ReadElementString
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "dCube" Then
                         pt.dCube = CInt(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "rotation" Then
                         pt.rotation = CSng(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "brightness" Then
                         pt.brightness = CSng(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "contrast" Then
                         pt.contrast = CSng(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "gamma" Then
                         pt.gamma = CSng(reader.ReadElementString)
-                        flag = True
+                        _read = True
                     End If
 
                     If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "PenLineColor" Then
@@ -2041,13 +2041,13 @@ Public Class Designer
                         ' started. A record without this element is never added to the
                         ' drawing. A file without ForeColor gives the pen colour.
                         If pt.ForeColor.IsEmpty Then pt.ForeColor = If(pt.penLine Is Nothing, source._designSettings.DesignForeColor, pt.penLine.Color)
-                        lstDrawOject.Add(pt)
+                        lstDrawObject.Add(pt)
                         pt = Nothing
                         pt = New ptObject
-                        flag = True
+                        _read = True
                     End If
 
-                    If Not flag Then
+                    If Not _read Then
                         reader.Read()
                     End If
 
@@ -2075,22 +2075,22 @@ Public Class Designer
     ''' </summary>
     Private Function NewName() As String
         Dim n As Integer = 0
-        For Each pt As ptObject In lstDrawOject.Concat(lstRedoDrawOject)
+        For Each pt As ptObject In lstDrawObject.Concat(lstRedoDrawObject)
             n = Math.Max(n, CInt(Val(Mid(pt.name, 4))))
         Next
         Return "obj" & (n + 1)
     End Function
 
     Public Sub CopySelectedObject()
-        lstCopiedSelDrawOject.Clear()
-        For Each pt As ptObject In lstSelDrawOject
-            lstCopiedSelDrawOject.Add(pt)
+        lstCopiedSelDrawObject.Clear()
+        For Each pt As ptObject In lstSelDrawObject
+            lstCopiedSelDrawObject.Add(pt)
         Next
     End Sub
 
     Public Sub PasteCopiedObject()
-        lstSelDrawOject.Clear()
-        For Each pto As Object In lstCopiedSelDrawOject
+        lstSelDrawObject.Clear()
+        For Each pto As Object In lstCopiedSelDrawObject
             Dim pt As New ptObject
             ' Each pasted object is renamed and moved 50 px left, keeping its orderDesign. The
             ' copied list is emptied afterwards, so a second paste needs a new copy.
@@ -2098,11 +2098,11 @@ Public Class Designer
             pt.name = NewName()
             pt.X1.X = pt.X1.X - 50
             pt.X2.X = pt.X2.X - 50
-            lstSelDrawOject.Add(pt)
-            lstDrawOject.Add(pt)
+            lstSelDrawObject.Add(pt)
+            lstDrawObject.Add(pt)
         Next
-        lstCopiedSelDrawOject.Clear()
-        source.setButtonSelectiobSelected()
+        lstCopiedSelDrawObject.Clear()
+        source.setButtonSelectionSelected()
         source.nMode = Tipo_Object.selection
         Draw()
 
@@ -2112,7 +2112,7 @@ Public Class Designer
         If source.bIncolla And source.bCopy Then
             Dim pX2 As Integer = 0
             Dim pX1 As Integer = 0
-            For Each obj As ptObject In lstSelDrawOject
+            For Each obj As ptObject In lstSelDrawObject
                 If pX2 < obj.X2.X Then
                     pX2 = obj.X2.X
                 End If
@@ -2124,16 +2124,16 @@ Public Class Designer
                 End If
             Next
             Dim diff As Integer = pX2 - pX1
-            For Each obj As ptObject In lstSelDrawOject
+            For Each obj As ptObject In lstSelDrawObject
                 Dim pto As New ptObject
                 'Clone
                 pto = obj
                 pto.name = NewName()
-                pto.orderDesign = lstDrawOject.Count + 1
+                pto.orderDesign = lstDrawObject.Count + 1
                 pto.X1.X = obj.X1.X - diff
                 pto.X2.X = obj.X2.X - diff
 
-                lstDrawOject.Add(pto)
+                lstDrawObject.Add(pto)
                 source.bIncolla = False
             Next
             Draw()
@@ -2145,12 +2145,12 @@ Public Class Designer
 
         Select Case source.nMode
             ' Clear empties the drawing, preview and curve lists and drops the loaded image,
-            ' but keeps lstRedoDrawOject and the selection. It then sets nMode to -1 so this
+            ' but keeps lstRedoDrawObject and the selection. It then sets nMode to -1 so this
             ' runs only once.
             Case Tipo_Object.Clear
-                lstDrawOject.Clear()
-                lstTempDrawOject.Clear()
-                lstCurveDrawOject.Clear()
+                lstDrawObject.Clear()
+                lstTempDrawObject.Clear()
+                lstCurveDrawObject.Clear()
                 source.imageBitmap = Nothing
                 Draw()
                 source.nMode = -1
@@ -2159,7 +2159,7 @@ Public Class Designer
             Case Tipo_Object.Image
                 If Not source.imageBitmap Is Nothing Then
                     ptObjectC.name = NewName()
-                    ptObjectC.orderDesign = lstDrawOject.Count + 1
+                    ptObjectC.orderDesign = lstDrawObject.Count + 1
                     ptObjectC.X1 = New Point(0, 0)
                     ptObjectC.bitmap = source.imageBitmap
                     ptObjectC.X2 = New Point(ptObjectC.X1.X + ptObjectC.bitmap.Size.Width, ptObjectC.X1.Y + ptObjectC.bitmap.Size.Height)
@@ -2169,7 +2169,7 @@ Public Class Designer
                     ptObjectC.gamma = 1.0
                     ptObjectC.brightness = 1.2F
                     source.nMode = -1
-                    lstDrawOject.Add(ptObjectC)
+                    lstDrawObject.Add(ptObjectC)
                     Draw()
                 End If
 
@@ -2177,16 +2177,16 @@ Public Class Designer
     End Sub
 
     Public Sub UpdateDesign(ByVal loc As Point)
-        lstSelUpdDrawOject.Clear()
+        lstSelUpdDrawObject.Clear()
         ' UpdateDesign moves the selection only when loc equals oldLocation. MouseMove sets
         ' oldLocation to that same point just before calling it, so the move always runs from
         ' there. Storing oldLocation after this call would stop drags from moving anything.
         If Not (oldLocation.Y <> loc.Y Or oldLocation.X <> loc.X) Then
-            For Each pt As ptObject In lstSelDrawOject
+            For Each pt As ptObject In lstSelDrawObject
                 movePtinSelection(pt)
             Next
-            lstSelDrawOject.Clear()
-            For Each pt In lstSelUpdDrawOject
+            lstSelDrawObject.Clear()
+            For Each pt In lstSelUpdDrawObject
                 AddSelectionObject(CType(pt, ptObject))
             Next
         End If
@@ -2275,23 +2275,23 @@ Public Class Designer
 
         ' The stored entry with the same name is replaced by the moved one. The moved objects
         ' are collected once each, by name, to rebuild the selection.
-        For Each pto As ptObject In lstDrawOject
+        For Each pto As ptObject In lstDrawObject
             If pto.name = pt.name And Not pto.name Is Nothing Then
-                lstDrawOject.Remove(pto)
-                lstDrawOject.Add(ptT)
+                lstDrawObject.Remove(pto)
+                lstDrawObject.Add(ptT)
                 Exit For
             End If
         Next
 
-        Dim bT As Boolean = False
-        For Each pto As Object In lstSelUpdDrawOject
+        Dim bFound As Boolean = False
+        For Each pto As Object In lstSelUpdDrawObject
             If ptT.name = pto.name Then
-                bT = True
+                bFound = True
                 Exit For
             End If
         Next
-        If Not bT Then
-            lstSelUpdDrawOject.Add(ptT)
+        If Not bFound Then
+            lstSelUpdDrawObject.Add(ptT)
         End If
     End Sub
 
@@ -2299,15 +2299,15 @@ Public Class Designer
     ''' The selection is unique by name; adding a name already selected does nothing.
     ''' </summary>
     Public Sub AddSelectionObject(ByVal obj As ptObject)
-        Dim flag As Boolean = False
-        For Each pt As ptObject In lstSelDrawOject
+        Dim bFound As Boolean = False
+        For Each pt As ptObject In lstSelDrawObject
             If pt.name = obj.name Then
-                flag = True
+                bFound = True
                 Exit For
             End If
         Next
-        If flag = False Then
-            lstSelDrawOject.Add(obj)
+        If bFound = False Then
+            lstSelDrawObject.Add(obj)
         End If
     End Sub
 

@@ -18,7 +18,7 @@ Public Class Geolocal
     Dim arrCtrlTextBox(5) As TextBox
 
     Const LATITUDINE As Integer = 0
-    Const LOGITUDINE As Integer = 1
+    Const LONGITUDINE As Integer = 1
     Const INDIRIZZO As Integer = 2
     Const NOME_DISPOSITIVO As Integer = 3
     Const SISTEMA As Integer = 4
@@ -119,15 +119,15 @@ Public Class Geolocal
         Dim secondsDenominator As UInteger = System.BitConverter.ToUInt32(propItem.Value, 20)
         Dim seconds As Single = CSng(secondsNumerator) / CSng(secondsDenominator)
 
-        Dim coorditate = degrees + (minutes / 60.0F) + (seconds / 3600.0F)
+        Dim coordinate = degrees + (minutes / 60.0F) + (seconds / 3600.0F)
 
         ' Only the first byte of the reference is read. S or W makes the result negative.
         Dim gpsRef As String = System.Text.Encoding.ASCII.GetString(New Byte() {propItemRef.Value(0)}) ' N, S, E, or W
         If gpsRef = "S" OrElse gpsRef = "W" Then
-            coorditate = 0 - coorditate
+            coordinate = 0 - coordinate
         End If
 
-        Return coorditate
+        Return coordinate
     End Function
 
     ''' <summary>
@@ -141,7 +141,7 @@ Public Class Geolocal
 
         ' GPS tags: 1 latitude ref, 2 latitude, 3 longitude ref, 4 longitude.
         arrCtrlTextBox(LATITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(1), bmp.GetPropertyItem(2))
-        arrCtrlTextBox(LOGITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(3), bmp.GetPropertyItem(4))
+        arrCtrlTextBox(LONGITUDINE).Text = GpsToFloat(bmp.GetPropertyItem(3), bmp.GetPropertyItem(4))
         bmp.Dispose()
 
     End Sub

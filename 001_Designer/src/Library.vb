@@ -125,11 +125,11 @@ Public Class Library
             prp.brightness = 1.2F
             prp.contrast = 1
             prp.gamma = 1
-            source.objDesigner.lstDrawOject.Add(prp)
+            source.objDesigner.lstDrawObject.Add(prp)
 
 
             ' The temporary PictureBox only supplied the position. The object is drawn from
-            ' lstDrawOject on the repaint that Invalidate requests.
+            ' lstDrawObject on the repaint that Invalidate requests.
             source.Design.Controls.Remove(pPictDrag)
             pPictDrag = Nothing
             source.Design.Invalidate()

@@ -329,13 +329,13 @@ Public Class PenSizeList
     Private Function ListPenSize() As IList
 
         ' Items come back in insertion order, 1 through 10.
-        Dim dataSoucre As New Collection
+        Dim dataSource As New Collection
         Dim i As Integer
 
         For i = 1 To 10
-            dataSoucre.Add(CStr(i))
+            dataSource.Add(CStr(i))
         Next
-        Return dataSoucre
+        Return dataSource
 
     End Function
 End Class

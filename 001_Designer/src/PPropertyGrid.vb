@@ -39,7 +39,7 @@ Public Class PPropertyGrid
     ''' The object as the drawing holds it now, sliders' changes included.
     ''' </summary>
     Public Function getPtObj() As ptObject
-        For Each pt As ptObject In objDesigner.lstDrawOject
+        For Each pt As ptObject In objDesigner.lstDrawObject
             If pt.name = ptObj.name Then Return pt
         Next
         Return ptObj
@@ -79,15 +79,15 @@ Public Class PPropertyGrid
             CType(FindForm(), Principal).UpdateColors()
         Else
             settings.SalvaSetting(ptObj)
-            For Each pt As ptObject In objDesigner.lstDrawOject
+            For Each pt As ptObject In objDesigner.lstDrawObject
                 If pt.name = ptObj.name Then
-                    objDesigner.lstDrawOject.Remove(pt)
+                    objDesigner.lstDrawObject.Remove(pt)
                     Exit For
                 End If
             Next
-            objDesigner.lstDrawOject.Add(ptObj)
-            objDesigner.lstSelDrawOject.Clear()
-            objDesigner.lstSelDrawOject.Add(ptObj)
+            objDesigner.lstDrawObject.Add(ptObj)
+            objDesigner.lstSelDrawObject.Clear()
+            objDesigner.lstSelDrawObject.Add(ptObj)
         End If
         objDesigner.Draw()
     End Sub

@@ -206,7 +206,7 @@ Public Class Principal
 
                 If i = 5 Then
                     oGl = New design3d.Obj3D(tabsPanel(i))
-                    oGl.CreaterControl()
+                    oGl.CreateControls()
                 End If
 
 
@@ -479,23 +479,23 @@ Public Class Principal
         End If
         ' Selection is cleared and the drawing redrawn before the bitmap is taken, and the viewer
         ' is blanked before the new bitmap is loaded; nothing happens with an empty drawing.
-        If rclick.TabIndex = 1 AndAlso objDesigner.lstDrawOject.Count > 0 Then
+        If rclick.TabIndex = 1 AndAlso objDesigner.lstDrawObject.Count > 0 Then
             objDesigner.deselectAll()
             objDesigner.Draw()
             stmPdf.acrobat.Navigate("about:blank")
             stmPdf.Load(objDesigner.getBitmap())
         End If
         ' Runs only with a selection; it takes the bitmap of the first selected object.
-        If rclick.TabIndex = 5 AndAlso objDesigner.lstSelDrawOject.Count > 0 Then
+        If rclick.TabIndex = 5 AndAlso objDesigner.lstSelDrawObject.Count > 0 Then
 
-            oGl.Init(objDesigner.lstSelDrawOject.Item(0).bitmap)
+            oGl.Init(objDesigner.lstSelDrawObject.Item(0).bitmap)
         End If
     End Sub
 
     ''' <summary>
     ''' Highlights only the selection tool, identified by its TabIndex.
     ''' </summary>
-    Public Sub setButtonSelectiobSelected()
+    Public Sub setButtonSelectionSelected()
         For Each ctrl In panelToolBarDesign.Controls
             If TypeOf ctrl Is CDButton Then
                 If ctrl.TabIndex = SELECTION Then
@@ -524,11 +524,11 @@ Public Class Principal
                     ' Zoom acts at once and returns without changing nMode, so the active drawing
                     ' tool stays in effect.
                     If ctrl.TabIndex = ZOOM_M Then
-                        objDesigner.ZooomM()
+                        objDesigner.ZoomM()
                         Exit Sub
                     End If
                     If ctrl.TabIndex = ZOOM_P Then
-                        objDesigner.ZooomP()
+                        objDesigner.ZoomP()
                         Exit Sub
                     End If
                 End If
@@ -595,7 +595,7 @@ Public Class Principal
                 Case CURVE
                     ' Starting the curve tool discards previous curve points so a new curve
                     ' begins.
-                    objDesigner.lstCurveDrawOject.Clear()
+                    objDesigner.lstCurveDrawObject.Clear()
                     objDesigner.bFinalizeDrawCurve = False
                 Case EXIT_APP
                     Me.Close()

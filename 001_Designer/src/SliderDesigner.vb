@@ -75,20 +75,20 @@ Public Class SliderDesigner
         ' minus 41, the span of the drawn line.
         If e.Button = Windows.Forms.MouseButtons.Left And bMouseDown = True And e.X > 6 And e.X < pPanel.Width - 41 Then
             stepSlider = e.X - 6
-            Dim vale As Single
+            Dim value As Single
             ' Which of the three fractional properties is written depends on the panel's Top, not
             ' on icon, so those panels must sit below 242, 282 and 320.
             If pPanel.Top < 242 Then
                 ' An x of 66 gives stepSlider 60 and a value of 0.54, and the cursor is drawn back
                 ' at x 66.
-                vale = (stepSlider - 6) / 100
-                ptObj.brightness = vale
+                value = (stepSlider - 6) / 100
+                ptObj.brightness = value
             ElseIf pPanel.Top < 282 Then
-                vale = (stepSlider - 6) / 100
-                ptObj.contrast = vale
+                value = (stepSlider - 6) / 100
+                ptObj.contrast = value
             ElseIf pPanel.Top < 320 Then
-                vale = (stepSlider - 6) / 100
-                ptObj.gamma = vale
+                value = (stepSlider - 6) / 100
+                ptObj.gamma = value
             Else
                 Select Case icon
 
@@ -99,23 +99,23 @@ Public Class SliderDesigner
                         ' zero or less.
                         If stepSlider > 6 Then ptObj.font = New System.Drawing.Font(ptObj.font.Name, stepSlider - 6)
                     Case PPropertyGrid.iconDCube
-                        vale = stepSlider - 6
-                        If stepSlider > 6 Then ptObj.dCube = vale
+                        value = stepSlider - 6
+                        If stepSlider > 6 Then ptObj.dCube = value
                 End Select
             End If
             draw()
             ' Exit For is required because the list changes during the loop. The object is
             ' re-added at the end and becomes the only selection.
-            For Each ptObjo As ptObject In objDesigner.lstDrawOject
+            For Each ptObjo As ptObject In objDesigner.lstDrawObject
                 If ptObjo.name = ptObj.name Then
-                    objDesigner.lstDrawOject.Remove(ptObjo)
+                    objDesigner.lstDrawObject.Remove(ptObjo)
                     Exit For
                 End If
 
             Next
-            objDesigner.lstDrawOject.Add(ptObj)
-            objDesigner.lstSelDrawOject.Clear()
-            objDesigner.lstSelDrawOject.Add(ptObj)
+            objDesigner.lstDrawObject.Add(ptObj)
+            objDesigner.lstSelDrawObject.Clear()
+            objDesigner.lstSelDrawObject.Add(ptObj)
             objDesigner.Draw()
         End If
     End Sub

@@ -45,7 +45,7 @@ Public Enum Tipo_Object
     bullone = 9
     paintBucket = 10
     selection = 11
-    delition = 14
+    deletion = 14
     Image = 15
     labelText = 16
     multipartSelect = 30

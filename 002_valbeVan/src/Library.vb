@@ -132,7 +132,7 @@ Public Class Library
             img.contrast = 1
             img.gamma = 1
 
-            source.objValbeVan.lstDrawOject.Add(img)
+            source.objValbeVan.lstDrawObject.Add(img)
 
             ' The temporary PictureBox only carries the position. It is removed once the object is
             ' listed, and Invalidate repaints from the list.

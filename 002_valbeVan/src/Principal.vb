@@ -421,7 +421,7 @@ Public Class Principal
             ' The preview is only refreshed when there is something drawn; deselecting and
             ' redrawing first means the bitmap is taken without a selection, and the blank page
             ' clears the previous document.
-            If objValbeVan.lstDrawOject.Count > 0 Then
+            If objValbeVan.lstDrawObject.Count > 0 Then
                 objValbeVan.deselectAll()
                 objValbeVan.Draw()
                 stmPdf.acrobat.Navigate("about:blank")
@@ -430,7 +430,7 @@ Public Class Principal
         End If
     End Sub
 
-    Public Sub setButtonSelectiobSelected()
+    Public Sub setButtonSelectionSelected()
         For Each tag As Object In panelToolBarDesign.Controls
             If (TypeOf tag Is CDButton) Then
                 If (tag.TabIndex = SELECTION) Then
@@ -461,11 +461,11 @@ Public Class Principal
                     ' Zoom buttons act at once and return, so they change neither the mode nor the
                     ' current selection.
                     If tag.TabIndex = ZOOM_M Then
-                        objValbeVan.ZooomM()
+                        objValbeVan.ZoomM()
                         Return
                     End If
                     If tag.TabIndex = ZOOM_P Then
-                        objValbeVan.ZooomP()
+                        objValbeVan.ZoomP()
                         Return
                     End If
                 End If
@@ -528,7 +528,7 @@ Public Class Principal
                     End If
                     objValbeVan.Draw()
                 Case CURVE
-                    objValbeVan.lstCurveDrawOject.Clear()
+                    objValbeVan.lstCurveDrawObject.Clear()
 
                     objValbeVan.bFinalizeDrawCurve = False
                 Case EXIT_APP

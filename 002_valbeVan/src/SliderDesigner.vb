@@ -118,16 +118,16 @@ Public Class SliderDesigner
                 draw()
                 ' Replaces only the first entry with the same name; Exit For right after Remove
                 ' stops the loop from continuing over the changed list.
-                For Each obj As ptObject In objValbeVan.lstDrawOject
+                For Each obj As ptObject In objValbeVan.lstDrawObject
                     If obj.name = ptObj.name Then
-                        objValbeVan.lstDrawOject.Remove(obj)
+                        objValbeVan.lstDrawObject.Remove(obj)
                         Exit For
                     End If
                 Next
-                objValbeVan.lstDrawOject.Add(ptObj)
+                objValbeVan.lstDrawObject.Add(ptObj)
                 ' Leaves this object as the only selection.
-                objValbeVan.lstSelDrawOject.Clear()
-                objValbeVan.lstSelDrawOject.Add(ptObj)
+                objValbeVan.lstSelDrawObject.Clear()
+                objValbeVan.lstSelDrawObject.Add(ptObj)
                 objValbeVan.Draw()
             End If
         End If

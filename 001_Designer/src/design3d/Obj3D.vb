@@ -38,7 +38,7 @@ Public Class Obj3D
     Private Z As Double = 0
 
     ''' <summary>
-    ''' Only stores the panel. CreaterControl must run before Init, draw or any paint, because draw
+    ''' Only stores the panel. CreateControls must run before Init, draw or any paint, because draw
     ''' reads both spinners and the handlers invalidate openGl.
     ''' </summary>
     Public Sub New(_PanParent As Panel)
@@ -51,7 +51,7 @@ Public Class Obj3D
     ''' then the GL view two pixels lower still. Positions come from PanParent.Left/Top, which are
     ''' the panel's coordinates in its own parent.
     ''' </summary>
-    Public Sub CreaterControl()
+    Public Sub CreateControls()
 
         NumericUpDown1 = New NumericUpDown()
         NumericUpDown1.Left = PanParent.Left
