@@ -485,13 +485,13 @@ Public Class Designer
         ' pen's default Solid style. Each shape routine repeats this mapping, so a new style
         ' must be added to every one of them.
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
 
@@ -528,13 +528,13 @@ Public Class Designer
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Dim myLGB As LinearGradientBrush = New LinearGradientBrush(pt.X1, pt.X2, pt.FillColor, pt.FillColor2)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
         g.DrawEllipse(myPen, New Rectangle(pt.X1, New Size(pt.X2.X - pt.X1.X, pt.X2.Y - pt.X1.Y)))
@@ -553,13 +553,13 @@ Public Class Designer
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Dim myLGB As LinearGradientBrush = New LinearGradientBrush(pt.X1, pt.X2, pt.FillColor, pt.FillColor2)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
 
@@ -596,13 +596,13 @@ Public Class Designer
             Dim myBrushT = New TextureBrush(CType(bm, Image))
 
             Select Case pt.penStyle
-                Case "______________________"
+                Case Principal.SOLID_STYLE
                     myPen.DashStyle = Drawing2D.DashStyle.Solid
-                Case "----------------------"
+                Case Principal.DASH_STYLE
                     myPen.DashStyle = Drawing2D.DashStyle.Dash
-                Case "......................"
+                Case Principal.DOT_STYLE
                     myPen.DashStyle = Drawing2D.DashStyle.Dot
-                Case "-.-.-.-.-.-.-.-.-.-.-."
+                Case Principal.DASDOT_STYLE
                     myPen.DashStyle = Drawing2D.DashStyle.DashDot
             End Select
 
@@ -639,13 +639,13 @@ Public Class Designer
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Dim myLGB As LinearGradientBrush = New LinearGradientBrush(pt.X1, pt.X2, pt.FillColor, pt.FillColor2)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
 
@@ -698,13 +698,13 @@ Public Class Designer
         Dim myBrush As SolidBrush = New SolidBrush(pt.ForeColor)
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
         g.DrawLine(myPen, pt.X1, pt.X2)
@@ -714,13 +714,13 @@ Public Class Designer
         Dim myBrush As SolidBrush = New SolidBrush(pt.ForeColor)
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
 
@@ -740,13 +740,13 @@ Public Class Designer
         Dim myPen As Pen = New Pen(myBrush, pt.penSize)
         Dim myLGB As LinearGradientBrush = New LinearGradientBrush(pt.X1, pt.X2, pt.FillColor, pt.FillColor2)
         Select Case pt.penStyle
-            Case "______________________"
+            Case Principal.SOLID_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case "----------------------"
+            Case Principal.DASH_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dash
-            Case "......................"
+            Case Principal.DOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case "-.-.-.-.-.-.-.-.-.-.-."
+            Case Principal.DASDOT_STYLE
                 myPen.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
 
@@ -814,10 +814,10 @@ Public Class Designer
         ' replaced by remove-and-add moves to the top of its group.
         lstDrawObject = (From i As ptObject In lstDrawObject Select i Order By i.bringToFront).ToList
         lstSelDrawObject = (From i As ptObject In lstSelDrawObject Select i Order By i.bringToFront).ToList
-        ' When nMode is 14, every selected object moves from lstDrawObject into
+        ' When nMode is Tipo_Object.deletion, every selected object moves from lstDrawObject into
         ' lstRedoDrawObject, matched by name, where Ctrl+Z can bring it back. The mode then
         ' returns to selection.
-        If source.nMode = 14 Then
+        If source.nMode = Tipo_Object.deletion Then
             source.nMode = Tipo_Object.selection
             For Each pt As ptObject In lstSelDrawObject
                 For Each pto As ptObject In lstDrawObject
@@ -1378,7 +1378,7 @@ Public Class Designer
             ptCurve.ForeColor = source._designSettings.DesignForeColor
             ptCurve.FillColor = source._designSettings.DesignFillColor
             ptCurve.FillColor2 = source._designSettings.DesignFillColor2
-            ptCurve.penStyle = "______________________"
+            ptCurve.penStyle = Principal.SOLID_STYLE
             ptCurve.draw = Tipo_Object.Curve
             ptCurve.brushBitmap = source._designSettings.DesignBitmap
 
@@ -1552,7 +1552,7 @@ Public Class Designer
                     ptObjectC.ForeColor = source._designSettings.DesignForeColor
                     ptObjectC.FillColor = source._designSettings.DesignFillColor
                     ptObjectC.FillColor2 = source._designSettings.DesignFillColor2
-                    ptObjectC.penStyle = "______________________"
+                    ptObjectC.penStyle = Principal.SOLID_STYLE
                     ptObjectC.draw = source.nMode
                     lstDrawObject.Add(ptObjectC)
                 ElseIf source.nMode > 0 And source.nMode < Tipo_Object.paintBucket And ptObjectC.name IsNot Nothing Then
@@ -1565,7 +1565,7 @@ Public Class Designer
                     ptObjectC.ForeColor = source._designSettings.DesignForeColor
                     ptObjectC.FillColor = source._designSettings.DesignFillColor
                     ptObjectC.FillColor2 = source._designSettings.DesignFillColor2
-                    ptObjectC.penStyle = "______________________"
+                    ptObjectC.penStyle = Principal.SOLID_STYLE
                     ptObjectC.brushBitmap = source._designSettings.DesignBitmap
                     ptObjectC.draw = source.nMode
                     lstTempDrawObject.Add(ptObjectC)
@@ -1682,7 +1682,7 @@ Public Class Designer
             ptObjectC.font = New Font(source._designSettings.DesignFont.Name, source._designSettings.DesignFont.Size)
             ptObjectC.bringToFront = True
             ptObjectC.brushBitmap = source._designSettings.DesignBitmap
-            ptObjectC.penStyle = "______________________"
+            ptObjectC.penStyle = Principal.SOLID_STYLE
             ptObjectC.FillColor = source._designSettings.DesignFillColor
             ptObjectC.FillColor2 = source._designSettings.DesignFillColor2
 
@@ -1728,7 +1728,7 @@ Public Class Designer
             ptObjectC.rotation = 0
             ptObjectC.penLine = New Pen(source._designSettings.DesignForeColor, 1)
             ptObjectC.brushBitmap = source._designSettings.DesignBitmap
-            ptObjectC.penStyle = "______________________"
+            ptObjectC.penStyle = Principal.SOLID_STYLE
             ptObjectC.penSize = 1.0F
             ptObjectC.dCube = 50
             ptObjectC.draw = source.nMode
@@ -1886,7 +1886,7 @@ Public Class Designer
                         pt.FillColor = source._designSettings.DesignFillColor
                         pt.FillColor2 = source._designSettings.DesignFillColor2
                         pt.penSize = 1.0F
-                        pt.penStyle = "______________________"
+                        pt.penStyle = Principal.SOLID_STYLE
                         pt.dCube = 50
                         pt.brightness = 1.2F
                         pt.contrast = 1.0

@@ -121,7 +121,7 @@ Public Class Library
             prp.bitmap = New Bitmap(pPictDrag.Image)
             ' X2 is the bottom-right corner: X1 plus the image size.
             prp.X2 = New Point(prp.X1.X + sourceImage.Width, pPictDrag.Top + sourceImage.Height)
-            prp.draw = 15
+            prp.draw = Tipo_Object.Image
             prp.brightness = 1.2F
             prp.contrast = 1
             prp.gamma = 1

@@ -16,7 +16,7 @@ Public Class ObjSetting
     ''' <summary>
     ''' PenStyleList is exclusive, so this start value is its first entry, 22 underscores.
     ''' </summary>
-    Private _PenStyle As String = "______________________"
+    Private _PenStyle As String = Principal.SOLID_STYLE
     ''' <summary>
     ''' Kept as text so that PenSizeList can offer "1" to "10". SalvaSetting converts it to Single.
     ''' </summary>
@@ -179,7 +179,7 @@ Public Class ObjSetting
 BrowsableAttribute(True), _
 ReadOnlyAttribute(False), _
 BindableAttribute(False), _
-DefaultValueAttribute("______________________"), _
+DefaultValueAttribute(Principal.SOLID_STYLE), _
 DesignOnlyAttribute(False), _
 DescriptionAttribute("PenStyle")> _
    Public Property PenStyle() As String
@@ -371,6 +371,6 @@ Public Class PenStyleList
 
     Private Function ListPenStyle() As IList
         ' Four patterns, each 22 characters long; the first is the _PenStyle start value.
-        Return New Collection() From {"______________________", "----------------------", "......................", "-.-.-.-.-.-.-.-.-.-.-."}
+        Return New Collection() From {Principal.SOLID_STYLE, Principal.DASH_STYLE, Principal.DOT_STYLE, Principal.DASDOT_STYLE}
     End Function
 End Class

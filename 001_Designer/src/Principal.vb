@@ -154,7 +154,7 @@ Public Class Principal
                 _designSettings.DesignBackColor, _
                 _appSettings.MenuForeColor, _
                 _appSettings.ApplicationFont, _
-                Len(arrCaption(i)) * FILL, 10 * 8)
+                Len(arrCaption(i)) * 10, 10 * 8)
             tabsButton(i).Name = "Tab" & i
             tabsButton(i).Left = PanelToolBar.Left
 
@@ -233,10 +233,10 @@ Public Class Principal
             btnMenu(i).Width = Properties.Width - 80
             btnMenu(i).Left = 25
             btnMenu(i).Height = HEIGHT_BUTTON
-            ' g grows by FILL per button, so button i sits at 10 + 40 * i, e.g. the third button
+            ' g grows by 10 per button, so button i sits at 10 + 40 * i, e.g. the third button
             ' (i = 2) at 90.
-            btnMenu(i).Top = FILL + i * btnMenu(i).Height + g
-            g += FILL
+            btnMenu(i).Top = 10 + i * btnMenu(i).Height + g
+            g += 10
             btnMenu(i).BackColor = _appSettings.MenuBackColor
             btnMenu(i).ForeColor = _appSettings.MenuForeColor
             btnMenu(i).FlatStyle = FlatStyle.Flat
@@ -287,7 +287,7 @@ Public Class Principal
         arrCaption = caption.Split("|")
         For i = 0 To arrCaption.Length - 1
             arrButton(i) = New CDButton
-            arrButton(i).Top = FILL
+            arrButton(i).Top = 10
 
             arrButton(i).Name = "BT" & i
             arrButton(i).Text = arrCaption(i)
@@ -306,9 +306,9 @@ Public Class Principal
             arrButton(i).Invalidate()
 
             If i = 0 Then
-                arrButton(i).Left = FILL
+                arrButton(i).Left = 10
             Else
-                arrButton(i).Left = arrButton(i - 1).Left + arrButton(i - 1).Width + FILL
+                arrButton(i).Left = arrButton(i - 1).Left + arrButton(i - 1).Width + 10
             End If
 
             AddHandler arrButton(i).Click, _
@@ -350,8 +350,7 @@ Public Class Principal
         appLogo = New Logo()
         appLogo.Left = 0
         appLogo.Dock = DockStyle.Right
-        ' EXIT_APP (20) is used here as a pixel offset.
-        appLogo.Top = EXIT_APP
+        appLogo.Top = 20
         appLogo.Width = 37
         appLogo.Height = 124
         appLogo.Visible = True
@@ -360,18 +359,18 @@ Public Class Principal
         Properties.Controls.Add(appLogo)
     End Sub
     ''' <summary>
-    ''' Re-lays out the toolbar buttons at Top FILL with the application font, using the current
+    ''' Re-lays out the toolbar buttons at Top 10 with the application font, using the current
     ''' form width; it does nothing before loading finishes.
     ''' </summary>
     Private Sub ReOrder()
         If Not bActivated Then Exit Sub
         Dim i As Integer
         For i = 0 To arrCaption.Length - 1
-            arrButton(i).Top = FILL
+            arrButton(i).Top = 10
             arrButton(i).Font = New Font(_appSettings.ApplicationFont.Name, _appSettings.ApplicationFont.Size)
             arrButton(i).Width = CInt(Me.Width / (arrButton.Length + 3))
             arrButton(i).Height = HEIGHT_BUTTON
-            arrButton(i).Left = If(i = 0, FILL, arrButton(i - 1).Left + arrButton(i - 1).Width + FILL)
+            arrButton(i).Left = If(i = 0, 10, arrButton(i - 1).Left + arrButton(i - 1).Width + 10)
         Next
         ToolBar.Height = 150
     End Sub
@@ -391,8 +390,8 @@ Public Class Principal
                 ' layout used at creation, before any panel is opened.
                 For i As Integer = 0 To btnMenu.Length - 1
                     btnMenu(i).Height = HEIGHT_BUTTON
-                    btnMenu(i).Top = FILL + i * btnMenu(i).Height + j
-                    j += FILL
+                    btnMenu(i).Top = 10 + i * btnMenu(i).Height + j
+                    j += 10
                     If btnMenu(i).Text = rclick.Text Then menuSel = i
                 Next
                 If panMenu(menuSel).Visible Then
@@ -406,12 +405,12 @@ Public Class Principal
                 panMenu(menuSel).Top = rclick.Bottom + 2
                 For i As Integer = menuSel + 1 To btnMenu.Length - 1
                     ' The first button after the open panel sits 1 pixel below it; the rest keep
-                    ' FILL spacing from the previous button.
+                    ' 10 pixels from the previous button.
                     If i = menuSel + 1 Then
                         btnMenu(i).Top = panMenu(menuSel).Bottom + 1
                     Else
 
-                        btnMenu(i).Top = btnMenu(i - 1).Bottom + +FILL
+                        btnMenu(i).Top = btnMenu(i - 1).Bottom + 10
                     End If
                 Next
             End If

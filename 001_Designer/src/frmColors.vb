@@ -67,7 +67,7 @@ Public Class frmColors
         '#################################
         'pulsante OK
         btnOK = New CDButton
-        btnOK.TabIndex = 21
+        btnOK.TabIndex = Principal.OK
         btnOK.setProperties("Conferma", Color.White, Color.White, 39, 39)
         ' "/" gives a Double that is rounded when stored as Integer: (505-78)/3 = 142.33 puts OK
         ' at x 142, and 142.33*2+39 = 323.67 puts Cancel at 324. The button row starts where the
@@ -79,7 +79,7 @@ Public Class frmColors
         '#################################
         'pulsante CANCEL
         btnCancel = New CDButton
-        btnCancel.TabIndex = 22
+        btnCancel.TabIndex = Principal.CANCEL
         btnCancel.setProperties("Annulla", Color.White, Color.White, 39, 39)
         btnCancel.Location = New Point((Me.Width - 3 * 26) / 3 * 2 + 39, 2 * panSliderHei + NumScreenYSlid + 1 + 50)
         AddHandler btnCancel.Click, AddressOf OnCancel

@@ -16,7 +16,7 @@ Public Class ObjSetting
     ''' This initial value equals the first entry of PenStyleList. The DefaultValueAttribute on
     ''' PenStyle holds a shorter string, so the grid treats the initial value as non-default.
     ''' </summary>
-    Private _PenStyle As String = "______________________"
+    Private _PenStyle As String = Principal.SOLID_STYLE
     ''' <summary>
     ''' Kept as a string so it matches the "1" to "10" values that PenSizeList offers.
     ''' </summary>
@@ -174,7 +174,7 @@ Public Class ObjSetting
 
     <System.ComponentModel.TypeConverterAttribute(GetType(PenStyleList)), _
    System.ComponentModel.Category("Draw"), _
-   System.ComponentModel.DefaultValueAttribute("______________________"), _
+   System.ComponentModel.DefaultValueAttribute(Principal.SOLID_STYLE), _
    System.ComponentModel.Description("PenStyle"), _
    System.ComponentModel.Browsable(True), _
    System.ComponentModel.ReadOnlyAttribute(False), _

@@ -23,7 +23,7 @@ Public Class PenStyleList
 
         ' The first entry must stay equal to ObjSetting's initial _PenStyle for the grid to show
         ' that value as a list choice.
-        Return New Collection() From {"______________________", "----------------------", "......................", "-.-.-.-.-.-.-.-.-.-.-."}
+        Return New Collection() From {Principal.SOLID_STYLE, Principal.DASH_STYLE, Principal.DOT_STYLE, Principal.DASDOT_STYLE}
 
     End Function
 

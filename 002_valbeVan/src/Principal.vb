@@ -195,10 +195,9 @@ Public Class Principal
             btnMenu(i).Width = PropertiesPan.Width - 80
             btnMenu(i).Left = 25
             btnMenu(i).Height = HEIGHT_BUTTON
-            ' FILL (10) doubles as the spacing here, so the buttons sit at 10, 50, 90 and so on,
-            ' 40 pixels apart; changing the FILL constant moves this layout.
-            btnMenu(i).Top = FILL + i * btnMenu(i).Height + ytop
-            ytop = ytop + FILL
+            ' The buttons sit at 10, 50, 90 and so on, 40 pixels apart.
+            btnMenu(i).Top = 10 + i * btnMenu(i).Height + ytop
+            ytop = ytop + 10
             btnMenu(i).BackColor = _appSettings.MenuBackColor
             btnMenu(i).ForeColor = _appSettings.MenuForeColor
             btnMenu(i).FlatStyle = FlatStyle.Flat
@@ -239,7 +238,7 @@ Public Class Principal
         arrCaption = caption.Split(CChar("|"))
         For i As Integer = 0 To arrCaption.Length - 1
             arrButton(i) = New CDButton
-            arrButton(i).Top = FILL
+            arrButton(i).Top = 10
             arrButton(i).Name = "BT" & i
             arrButton(i).Text = arrCaption(i)
             arrButton(i).TabIndex = i
@@ -252,9 +251,9 @@ Public Class Principal
 
             arrButton(i).Invalidate()
             If (i = 0) Then
-                arrButton(i).Left = FILL
+                arrButton(i).Left = 10
             Else
-                arrButton(i).Left = arrButton(i - 1).Left + arrButton(i - 1).Width + FILL
+                arrButton(i).Left = arrButton(i - 1).Left + arrButton(i - 1).Width + 10
             End If
             AddHandler arrButton(i).Click, AddressOf HandleDynamicButtonClick
             panelToolBarDesign.Controls.Add(arrButton(i))
@@ -286,8 +285,7 @@ Public Class Principal
         logo = New Logo()
         logo.Left = 0
         logo.Dock = DockStyle.Right
-        ' EXIT_APP is 20, so the logo starts 20 pixels from the top.
-        logo.Top = EXIT_APP
+        logo.Top = 20
         logo.Width = 37
         logo.Height = 124
         logo.Visible = True
@@ -298,13 +296,13 @@ Public Class Principal
     Private Sub ReOrder()
         If bActivated Then
             For i = 0 To arrCaption.Length - 1
-                ' After a reorder the tool buttons sit at FILL, as when they were first created,
+                ' After a reorder the tool buttons sit at 10, as when they were first created,
                 ' with the application font.
-                arrButton(i).Top = FILL
+                arrButton(i).Top = 10
                 arrButton(i).Font = New Font(_appSettings.ApplicationFont.Name, _appSettings.ApplicationFont.Size)
                 arrButton(i).Width = Me.Width / (arrButton.Length + 3)
                 arrButton(i).Height = HEIGHT_BUTTON
-                arrButton(i).Left = If(i = 0, FILL, arrButton(i - 1).Left + arrButton(i - 1).Width + FILL)
+                arrButton(i).Left = If(i = 0, 10, arrButton(i - 1).Left + arrButton(i - 1).Width + 10)
             Next
             ToolBar.Height = 150
         End If
@@ -327,8 +325,8 @@ Public Class Principal
                 i = 0
                 For j = 0 To btnMenu.Length - 1
                     btnMenu(j).Height = HEIGHT_BUTTON
-                    btnMenu(j).Top = FILL + j * btnMenu(j).Height + i
-                    i = i + FILL
+                    btnMenu(j).Top = 10 + j * btnMenu(j).Height + i
+                    i = i + 10
                     If btnMenu(j).Text = btn.Text Then
                         menuSel = j
                     End If
@@ -350,7 +348,7 @@ Public Class Principal
                         If j = menuSel + 1 Then
                             btnMenu(j).Top = panMenu(menuSel).Bottom + 1
                         Else
-                            btnMenu(j).Top = btnMenu(j - 1).Bottom + FILL
+                            btnMenu(j).Top = btnMenu(j - 1).Bottom + 10
                         End If
                     Next
                 End If
