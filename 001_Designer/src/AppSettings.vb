@@ -220,28 +220,24 @@ System.ComponentModel.DesignOnly(False)> _
 
 
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "BackColor" Then
-                        Dim temp As String = xmlr.ReadElementString
                         ' The value is the signed ARGB integer from ToArgb, alpha included.
                         ' For example, Color.Black is stored as -16777216. The colour read
                         ' back has no name, so it is not equal to the named Color with "=",
                         ' even though its ARGB matches.
-                        ApplicationBackColor = Color.FromArgb(CInt(temp))
+                        ApplicationBackColor = Color.FromArgb(CInt(xmlr.ReadElementString))
                         _read = True
                     End If
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "ForeColor" Then
-                        Dim temp As String = xmlr.ReadElementString
-                        ApplicationForeColor = Color.FromArgb(CInt(temp))
+                        ApplicationForeColor = Color.FromArgb(CInt(xmlr.ReadElementString))
                         _read = True
                     End If
 
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "MenuBackColor" Then
-                        Dim temp As String = xmlr.ReadElementString
-                        MenuBackColor = Color.FromArgb(CInt(temp))
+                        MenuBackColor = Color.FromArgb(CInt(xmlr.ReadElementString))
                         _read = True
                     End If
                     If xmlr.NodeType = XmlNodeType.Element AndAlso xmlr.Name = "MenuForeColor" Then
-                        Dim temp As String = xmlr.ReadElementString
-                        MenuForeColor = Color.FromArgb(CInt(temp))
+                        MenuForeColor = Color.FromArgb(CInt(xmlr.ReadElementString))
                         _read = True
                     End If
 

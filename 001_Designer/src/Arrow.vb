@@ -4,7 +4,7 @@ Public Class Arrow
     'Solid, Dash, Dot, DashDot, DashDotDot
     'g = graphics
 
-    Sub ArrowEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
+    Sub ArrowEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Drawing2D.DashStyle)
         If pt.brushBitmap <> Nothing Then
 
             ' The picture, brush and pen are released after the line is drawn, which also frees
@@ -26,7 +26,7 @@ Public Class Arrow
 
     End Sub
 
-    Sub ArrowStartEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Single)
+    Sub ArrowStartEnd(ByVal g As Graphics, ByVal pt As ptObject, ByVal ds As Drawing2D.DashStyle)
         If pt.brushBitmap <> Nothing Then
 
             ' The picture, brush and pen are released after the line is drawn, which also frees

@@ -13,7 +13,7 @@ Public Class BrushPanel
     ''' </summary>
     Private frm As New frmBrushes()
     Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
-        If ((Not (context) Is Nothing) AndAlso (Not (context.Instance) Is Nothing) AndAlso (Not (provider) Is Nothing)) Then
+        If context IsNot Nothing AndAlso context.Instance IsNot Nothing AndAlso provider IsNot Nothing Then
             With frm
                 .StartPosition = FormStartPosition.CenterScreen
                 ' Only a chosen brush closes it with OK; a closed dialog keeps the value.
@@ -24,7 +24,7 @@ Public Class BrushPanel
     End Function
 
     Public Overloads Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
-        If Not (context Is Nothing) AndAlso Not (context.Instance Is Nothing) Then
+        If context IsNot Nothing AndAlso context.Instance IsNot Nothing Then
             ' Modal makes the property grid show an ellipsis button that calls EditValue.
             Return UITypeEditorEditStyle.Modal
         End If

@@ -23,8 +23,7 @@ Public Class DBConnect
         End If
         u = CurDIR & "Database\designer.mdb"
 
-        Dim Temp = "Provider=Microsoft.Jet.OleDb.4.0;Data Source=" & u & ";Persist Security Info=False;"
-        Conn.ConnectionString = Temp
+        Conn.ConnectionString = "Provider=Microsoft.Jet.OleDb.4.0;Data Source=" & u & ";Persist Security Info=False;"
         Conn.Open()
         isOpen = True
 

@@ -510,7 +510,7 @@ Public Class Designer
             ' brushBitmap counts as no texture.
             If Not pt.brushBitmap = Nothing Then
                 Dim bm = New Bitmap(pt.brushBitmap)
-                Dim brushBitmap = New TextureBrush(CType(bm, Image))
+                Dim brushBitmap = New TextureBrush(bm)
                 g.FillPolygon(brushBitmap, myArray)
             Else
                 ' The fill gradient runs from the first curve point to the last.
@@ -540,7 +540,7 @@ Public Class Designer
         g.DrawEllipse(myPen, New Rectangle(pt.X1, New Size(pt.X2.X - pt.X1.X, pt.X2.Y - pt.X1.Y)))
         If Not pt.brushBitmap = Nothing Then
             Dim bm = New Bitmap(pt.brushBitmap)
-            Dim myBrushT = New TextureBrush(CType(bm, Image))
+            Dim myBrushT = New TextureBrush(bm)
             ' The fill starts 1 px inside X1 and is drawn after the outline.
             g.FillEllipse(myBrushT, pt.X1.X + 1, pt.X1.Y + 1, pt.X2.X - pt.X1.X - 1, pt.X2.Y - pt.X1.Y - 1)
         Else
@@ -566,7 +566,7 @@ Public Class Designer
         g.DrawRectangle(myPen, New Rectangle(pt.X1, New Size(pt.X2.X - pt.X1.X, pt.X2.Y - pt.X1.Y)))
         If Not pt.brushBitmap = Nothing Then
             Dim bm = New Bitmap(pt.brushBitmap)
-            Dim myBrushT = New TextureBrush(CType(bm, Image))
+            Dim myBrushT = New TextureBrush(bm)
             g.FillRectangle(myBrushT, pt.X1.X + 1, pt.X1.Y + 1, pt.X2.X - pt.X1.X - 1, pt.X2.Y - pt.X1.Y - 1)
         Else
             g.FillRectangle(myLGB, pt.X1.X + 1, pt.X1.Y + 1, pt.X2.X - pt.X1.X - 1, pt.X2.Y - pt.X1.Y - 1)
@@ -593,7 +593,7 @@ Public Class Designer
             DrawBulloneWithoutTexture(pt)
         Else
             Dim bm = New Bitmap(pt.brushBitmap)
-            Dim myBrushT = New TextureBrush(CType(bm, Image))
+            Dim myBrushT = New TextureBrush(bm)
 
             Select Case pt.penStyle
                 Case Principal.SOLID_STYLE
@@ -674,7 +674,7 @@ Public Class Designer
     Private Sub DrawLabel(ByVal pt As ptObject)
         If Not pt.brushBitmap = Nothing Then
             Dim bm = New Bitmap(pt.brushBitmap)
-            Dim myBrushT = New TextureBrush(CType(bm, Image))
+            Dim myBrushT = New TextureBrush(bm)
             If pt.directionText = "Vertical" Then
                 ' DirectionVertical lays the text out top to bottom, which is why InRegion and
                 ' DrawCursor swap the width and height estimates for vertical labels.
@@ -765,7 +765,7 @@ Public Class Designer
 
         If Not pt.brushBitmap = Nothing Then
             Dim bm = New Bitmap(pt.brushBitmap)
-            Dim myBrushT = New TextureBrush(CType(bm, Image))
+            Dim myBrushT = New TextureBrush(bm)
 
             g.FillRectangle(myBrushT, pt.X1.X + 1, pt.X1.Y + 1, pt.X2.X - pt.X1.X - 1, pt.X2.Y - pt.X1.Y - 1)
         Else
@@ -988,7 +988,7 @@ Public Class Designer
 
                 If Not source._designSettings.DesignBitmap = Nothing Then
                     Dim bm = New Bitmap(source._designSettings.DesignBitmap)
-                    Dim brushBitmap = New TextureBrush(CType(bm, Image))
+                    Dim brushBitmap = New TextureBrush(bm)
                     g.FillPolygon(brushBitmap, myArray)
                 Else
                     Dim myLGB As New LinearGradientBrush(myArray(0), myArray(points.Count() - 1), source._designSettings.DesignFillColor, source._designSettings.DesignFillColor2)
@@ -1312,8 +1312,7 @@ Public Class Designer
                 End If
             Else
 
-                ' ptObjectC is reset and starts at the click point. Its name comes from the
-                ' current object count, so with four objects it becomes obj5.
+                ' ptObjectC is reset and starts at the click point, under a new name.
                 ptObjectC = Nothing
                 ptObjectC.X1.X = e.Location.X + HscrollX
                 ptObjectC.X1.Y = e.Location.Y + VscrollY

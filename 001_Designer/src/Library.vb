@@ -105,7 +105,7 @@ Public Class Library
         sourceImage = CType(e.Data.GetData(DataFormats.Bitmap, True), Bitmap)
         If endDrag = False Then
             pPictDrag = New PictureBox
-            pPictDrag.Image = CType(sourceImage, Image)
+            pPictDrag.Image = sourceImage
             ' DragEventArgs X and Y are screen coordinates, taken into the canvas's own. Top is
             ' raised by the image height so the image's bottom edge sits at the pointer.
             Dim drop As Point = source.Design.PointToClient(New Point(e.X, e.Y))

@@ -222,9 +222,7 @@ Public Class Menu
     ''' </summary>
     Public Function getBottomMenu() As Integer
 
-        Dim oY As Integer = mLabel(0).Bottom
-
-        Return oY
+        Return mLabel(0).Bottom
 
     End Function
 

@@ -175,7 +175,6 @@ Public Class SliderDesigner
             sCol = key(i).Split(",")
             bm.SetPixel(CDbl(sCol(0)) + iW, CDbl(sCol(1)) + iH, Color.FromArgb(sCol(2), sCol(3), sCol(4)))
         Next i
-        key = icon.Split(";")
         'draw the line steps
         Using linePen As New Pen(clrCursor)
             g.DrawLine(linePen, 5, CSng(bm.Height / 2), bm.Width - 42, CSng(bm.Height / 2))

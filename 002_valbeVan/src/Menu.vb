@@ -213,8 +213,7 @@ Public Class Menu
     ''' Labels sit at Top 0 of the bar, so this is HEIGHT_ITEM, 30, relative to the bar.
     ''' </summary>
     Public Function getBottomMenu() As Integer
-        Dim r As Integer = mLabel(0).Bottom
-        Return r
+        Return mLabel(0).Bottom
     End Function
 
 End Class

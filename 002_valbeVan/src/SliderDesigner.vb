@@ -194,7 +194,6 @@ Public Class SliderDesigner
             bm.SetPixel(param(0) + dX, param(1) + dY, System.Drawing.Color.FromArgb(CType(param(2), Integer), CType(param(3), Integer), CType(param(4), Integer)))
         Next i
 
-        px = icon.Split(";")
         ' The track stops at width-42, leaving room for the icon.
         Using linePen As New Pen(clrCursor)
             g.DrawLine(linePen, 5, CType(bm.Height / 2, System.Int32), bm.Width - 42, CType(bm.Height / 2, System.Int32))
