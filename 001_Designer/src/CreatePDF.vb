@@ -71,14 +71,14 @@ Public Class CreatePDF
 
         ' cm scales the unit image square to w × h points, so the picture fills the MediaBox. The
         ' leading line break ends the stream keyword, so Length leaves its two bytes out.
-        Dim im3 As String = "" & vbCrLf &
+        Dim contents As String = "" & vbCrLf &
                             "q" & vbCrLf &
                             w & " 0 0 " & h & " 0 0 cm" & vbCrLf &
                             "/Im1 Do" & vbCrLf &
                             "Q" & vbCrLf
 
         off.Add(out.Position)
-        WriStr(off.Count & " 0 obj <</Length " & (im3.Length - 2) & ">>stream" & im3 &
+        WriStr(off.Count & " 0 obj <</Length " & (contents.Length - 2) & ">>stream" & contents &
                "endstream" & vbCrLf &
                "endobj" & vbCrLf)
 
@@ -97,14 +97,14 @@ Public Class CreatePDF
 
         Dim len As Long = out.Position
         Dim bufsize As Integer = 1024
-        Dim refil As FileStream = File.Open(imgFile, FileMode.Open)
+        Dim imgStream As FileStream = File.Open(imgFile, FileMode.Open)
         Dim buf(bufsize - 1) As Byte
-        Dim readCount As Integer = refil.Read(buf, 0, bufsize)
+        Dim readCount As Integer = imgStream.Read(buf, 0, bufsize)
         While (readCount > 0)
             out.Write(buf, 0, readCount)
-            readCount = refil.Read(buf, 0, bufsize)
+            readCount = imgStream.Read(buf, 0, bufsize)
         End While
-        refil.Close()
+        imgStream.Close()
         ' This is the number of JPEG bytes copied, written below as object 5.
         len = out.Position - len
         Me.WriStr(vbCrLf)

@@ -11,17 +11,17 @@ Public Class DBConnect
 
     Public Sub Connect()
         Dim u As String
-        Dim CurDIR As String
-        CurDIR = Application.ExecutablePath
-        CurDIR = CurDIR.ToLower
-        Dim x As Integer = CurDIR.IndexOf("designer.exe")
+        Dim appDir As String
+        appDir = Application.ExecutablePath
+        appDir = appDir.ToLower
+        Dim x As Integer = appDir.IndexOf("designer.exe")
 
         If x > 0 Then
-            CurDIR = CurDIR.Substring(0, x)
+            appDir = appDir.Substring(0, x)
         Else
             Exit Sub
         End If
-        u = CurDIR & "Database\designer.mdb"
+        u = appDir & "Database\designer.mdb"
 
         Conn.ConnectionString = "Provider=Microsoft.Jet.OleDb.4.0;Data Source=" & u & ";Persist Security Info=False;"
         Conn.Open()

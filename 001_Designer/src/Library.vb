@@ -100,7 +100,7 @@ Public Class Library
     End Sub
 
     Private Sub DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
-        Dim prp As New ptObject
+        Dim img As New ptObject
         Dim sourceImage As Bitmap
         sourceImage = CType(e.Data.GetData(DataFormats.Bitmap, True), Bitmap)
         If endDrag = False Then
@@ -115,17 +115,17 @@ Public Class Library
             pPictDrag.Height = sourceImage.Height
             source.Design.Controls.Add(pPictDrag)
             pPictDrag.BringToFront()
-            prp.name = "img" & source.objDesigner.getObjCount
-            prp.X1 = New Point(pPictDrag.Left, pPictDrag.Top)
+            img.name = "img" & source.objDesigner.getObjCount
+            img.X1 = New Point(pPictDrag.Left, pPictDrag.Top)
             ' The drawn object gets its own Bitmap copy, separate from the thumbnail's image.
-            prp.bitmap = New Bitmap(pPictDrag.Image)
+            img.bitmap = New Bitmap(pPictDrag.Image)
             ' X2 is the bottom-right corner: X1 plus the image size.
-            prp.X2 = New Point(prp.X1.X + sourceImage.Width, pPictDrag.Top + sourceImage.Height)
-            prp.draw = Tipo_Object.Image
-            prp.brightness = 1.2F
-            prp.contrast = 1
-            prp.gamma = 1
-            source.objDesigner.lstDrawObject.Add(prp)
+            img.X2 = New Point(img.X1.X + sourceImage.Width, pPictDrag.Top + sourceImage.Height)
+            img.draw = Tipo_Object.Image
+            img.brightness = 1.2F
+            img.contrast = 1
+            img.gamma = 1
+            source.objDesigner.lstDrawObject.Add(img)
 
 
             ' The temporary PictureBox only supplied the position. The object is drawn from

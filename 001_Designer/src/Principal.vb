@@ -111,7 +111,7 @@ Public Class Principal
     Public stmPdf As pdfDesign.StampaPdf
     Public oGl As design3d.Obj3D
     Public HscrollX As Int32
-    Public VscrollV As Int32
+    Public VscrollY As Int32
 
     Public Const SOLID_STYLE As String = "______________________"
     Public Const DASH_STYLE As String = "----------------------"

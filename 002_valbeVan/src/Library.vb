@@ -102,23 +102,23 @@ Public Class Library
 
     Private Sub DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
 
-        Dim b As Bitmap
+        Dim sourceImage As Bitmap
         Dim img As New ptObject
 
-        b = CType(e.Data.GetData(DataFormats.Bitmap, True), Bitmap)
+        sourceImage = CType(e.Data.GetData(DataFormats.Bitmap, True), Bitmap)
 
         ' endDrag lets one mouse press add only one object. MouseDown resets it.
         If Not endDrag Then
             pPictDrag = New PictureBox
-            pPictDrag.Image = b
+            pPictDrag.Image = sourceImage
             ' The drop point comes in screen coordinates and is taken into the drawing panel's.
             Dim drop As Point = source.DrawPan.PointToClient(New Point(e.X, e.Y))
             pPictDrag.Left = drop.X + HscrollX
             ' Top subtracts the bitmap height, so the drop point becomes the image's lower-left
             ' corner.
-            pPictDrag.Top = drop.Y + VscrollY - b.Height
-            pPictDrag.Width = b.Width
-            pPictDrag.Height = b.Height
+            pPictDrag.Top = drop.Y + VscrollY - sourceImage.Height
+            pPictDrag.Width = sourceImage.Width
+            pPictDrag.Height = sourceImage.Height
             source.DrawPan.Controls.Add(pPictDrag)
             pPictDrag.BringToFront()
 
@@ -126,7 +126,7 @@ Public Class Library
             img.X1 = New Point(pPictDrag.Left, pPictDrag.Top)
             ' The stored object gets its own new Bitmap, separate from the PictureBox image.
             img.bitmap = New Bitmap(pPictDrag.Image)
-            img.X2 = New Point(img.X1.X + b.Width, pPictDrag.Top + b.Height)
+            img.X2 = New Point(img.X1.X + sourceImage.Width, pPictDrag.Top + sourceImage.Height)
             img.draw = Tipo_Object.Image
             img.brightness = 1.2F
             img.contrast = 1

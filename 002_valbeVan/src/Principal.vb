@@ -111,7 +111,7 @@ Public Class Principal
     ' PDF print
     Public stmPdf As pdfDraw.PrintPdf
     Public HscrollX As Integer
-    Public VscrollV As Integer
+    Public VscrollY As Integer
 
 
     ' style
