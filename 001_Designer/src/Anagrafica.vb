@@ -135,7 +135,7 @@ Public Class Anagrafica
         connectDb.Connect()
         ' If the connection failed, the grid is still added empty, so the layout does not change.
         If connectDb.isOpen Then
-            dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
+            dataGrid.DataSource = connectDb.getDataSet(DBConnect.TABLE_ANAGRAFICA, 1000).Tables(0)
         End If
         panelAnag.Controls.Add(dataGrid)
     End Sub
@@ -156,7 +156,7 @@ Public Class Anagrafica
             ' Returning here leaves the grid showing the rows it had before the insert.
             Exit Sub
         End Try
-        dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
+        dataGrid.DataSource = connectDb.getDataSet(DBConnect.TABLE_ANAGRAFICA, 1000).Tables(0)
     End Sub
 
     ''' <summary>
@@ -174,7 +174,7 @@ Public Class Anagrafica
             MessageBox.Show(ex.Message)
             Exit Sub
         End Try
-        dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
+        dataGrid.DataSource = connectDb.getDataSet(DBConnect.TABLE_ANAGRAFICA, 1000).Tables(0)
     End Sub
 
     ''' <summary>
@@ -190,7 +190,7 @@ Public Class Anagrafica
             MessageBox.Show(ex.Message)
             Exit Sub
         End Try
-        dataGrid.DataSource = connectDb.getDataSet(0, 1000).Tables(0)
+        dataGrid.DataSource = connectDb.getDataSet(DBConnect.TABLE_ANAGRAFICA, 1000).Tables(0)
     End Sub
 
     Private Sub SelectItem(ByVal sender As Object, ByVal e As EventArgs)

@@ -76,7 +76,7 @@ Public Class Designer
     Sub New(ByRef _source As Principal)
         source = _source
         ' Starting in Clear mode means the first Update call empties the object lists and sets
-        ' nMode to -1.
+        ' nMode to NONE.
         source.nMode = Tipo_Object.Clear
 
         editText.Name = "label"
@@ -2144,7 +2144,7 @@ Public Class Designer
 
         Select Case source.nMode
             ' Clear empties the drawing, preview and curve lists and drops the loaded image,
-            ' but keeps lstRedoDrawObject and the selection. It then sets nMode to -1 so this
+            ' but keeps lstRedoDrawObject and the selection. It then sets nMode to NONE so this
             ' runs only once.
             Case Tipo_Object.Clear
                 lstDrawObject.Clear()
@@ -2152,9 +2152,9 @@ Public Class Designer
                 lstCurveDrawObject.Clear()
                 source.imageBitmap = Nothing
                 Draw()
-                source.nMode = -1
+                source.nMode = Principal.NONE
             ' A loaded image is placed once at the origin at its natural size; nMode becomes
-            ' -1 afterwards.
+            ' NONE afterwards.
             Case Tipo_Object.Image
                 If Not source.imageBitmap Is Nothing Then
                     ptObjectC.name = NewName()
@@ -2167,7 +2167,7 @@ Public Class Designer
                     ptObjectC.contrast = 1.0
                     ptObjectC.gamma = 1.0
                     ptObjectC.brightness = 1.2F
-                    source.nMode = -1
+                    source.nMode = Principal.NONE
                     lstDrawObject.Add(ptObjectC)
                     Draw()
                 End If
