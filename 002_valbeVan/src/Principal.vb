@@ -315,12 +315,12 @@ Public Class Principal
     ''' </summary>
     Private Sub btnMenu_click(sender As Object, e As System.EventArgs)
         Dim btn As Button = sender
-        For Each tag As Object In PropertiesPan.Controls
-            If (tag.name <> "tooltip") Then
-                tag.foreColor = _appSettings.MenuForeColor
+        For Each ctrl As Object In PropertiesPan.Controls
+            If (ctrl.name <> "tooltip") Then
+                ctrl.foreColor = _appSettings.MenuForeColor
             End If
 
-            If ((TypeOf tag Is Button) And btn.Text = tag.Text) Then
+            If ((TypeOf ctrl Is Button) And btn.Text = ctrl.Text) Then
                 Dim i As Integer
                 i = 0
                 For j = 0 To btnMenu.Length - 1
@@ -429,12 +429,12 @@ Public Class Principal
     End Sub
 
     Public Sub setButtonSelectionSelected()
-        For Each tag As Object In panelToolBarDesign.Controls
-            If (TypeOf tag Is CDButton) Then
-                If (tag.TabIndex = SELECTION) Then
-                    tag.setSelected(True)
+        For Each ctrl As Object In panelToolBarDesign.Controls
+            If (TypeOf ctrl Is CDButton) Then
+                If (ctrl.TabIndex = SELECTION) Then
+                    ctrl.setSelected(True)
                 Else
-                    tag.setSelected(False)
+                    ctrl.setSelected(False)
                 End If
             End If
         Next
@@ -444,25 +444,25 @@ Public Class Principal
 
         Me.Cursor = Cursors.Arrow 'reset cursor
 
-        For Each tag As Object In panelToolBarDesign.Controls
+        For Each ctrl As Object In panelToolBarDesign.Controls
 
-            If (TypeOf tag Is CDButton) Then
-                tag.setSelected(False)
+            If (TypeOf ctrl Is CDButton) Then
+                ctrl.setSelected(False)
             End If
         Next
         Dim cbutton As CDButton = CType(sender, CDButton)
 
-        For Each tag As Object In panelToolBarDesign.Controls
-            If (TypeOf tag Is CDButton) Then
-                tag.setSelected(False)
-                If (cbutton.TabIndex = tag.TabIndex) Then
+        For Each ctrl As Object In panelToolBarDesign.Controls
+            If (TypeOf ctrl Is CDButton) Then
+                ctrl.setSelected(False)
+                If (cbutton.TabIndex = ctrl.TabIndex) Then
                     ' Zoom buttons act at once and return, so they change neither the mode nor the
                     ' current selection.
-                    If tag.TabIndex = ZOOM_M Then
+                    If ctrl.TabIndex = ZOOM_M Then
                         objValbeVan.ZoomM()
                         Return
                     End If
-                    If tag.TabIndex = ZOOM_P Then
+                    If ctrl.TabIndex = ZOOM_P Then
                         objValbeVan.ZoomP()
                         Return
                     End If
@@ -573,9 +573,9 @@ Public Class Principal
             End If
             If ((arrButton(0).BackColor <> _appSettings.MenuBackColor) Or (arrButton(0).ForeColor <> _appSettings.MenuForeColor)) Then
 
-                For Each tag As Object In panelToolBarDesign.Controls
-                    If (TypeOf tag Is CDButton) Then
-                        tag.updateIconsColor(_appSettings.MenuBackColor, _appSettings.MenuForeColor)
+                For Each ctrl As Object In panelToolBarDesign.Controls
+                    If (TypeOf ctrl Is CDButton) Then
+                        ctrl.updateIconsColor(_appSettings.MenuBackColor, _appSettings.MenuForeColor)
                     End If
                 Next
             End If
@@ -659,8 +659,8 @@ Public Class Principal
         If Not (objValbeVan Is Nothing) Then
             If (objValbeVan.editText.Visible = True) Then
                 objValbeVan.editText.Visible = False
-                ' Leaving the canvas ends text editing and clears the mode, the same as NONE.
-                nMode = -1
+                ' Leaving the canvas ends text editing and clears the mode.
+                nMode = NONE
             End If
         End If
     End Sub

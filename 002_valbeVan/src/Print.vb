@@ -53,13 +53,13 @@ Public Class Print
         printDocument1.DocumentName = documentName
         ' FileMode.Open throws if the file is missing; ReadDocument does not catch it, so the
         ' caller receives the exception.
-        Dim FILE_NAME As New System.IO.FileStream(documentPath & documentName, System.IO.FileMode.Open)
-        Dim TextIn As New System.IO.StreamReader(FILE_NAME)
+        Dim stream As New System.IO.FileStream(documentPath & documentName, System.IO.FileMode.Open)
+        Dim reader As New System.IO.StreamReader(stream)
 
         ' Read the document contents and store them in the stringToPrint variable.
-        documentContents = TextIn.ReadToEnd()
+        documentContents = reader.ReadToEnd()
         ' Closing the reader closes the stream and frees the file.
-        TextIn.Close()
+        reader.Close()
         stringToPrint = documentContents
     End Sub
 

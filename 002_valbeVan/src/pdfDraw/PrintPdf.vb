@@ -37,11 +37,11 @@ Public Class PrintPdf
     End Sub
 
     Public Sub Load(ByVal Bmp As Bitmap)
-        Dim cp As New CreatePDF
+        Dim pdfCreator As New CreatePDF
         Try
             CreatePDFControls()
             ' The new browser navigates to whatever CreatePdf returns for the bitmap.
-            acrobat.Navigate(cp.CreatePdf(Bmp))
+            acrobat.Navigate(pdfCreator.CreatePdf(Bmp))
             acrobat.Show()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "valbeVan", MessageBoxButtons.OK, MessageBoxIcon.Information)
