@@ -1845,15 +1845,15 @@ Public Class Designer
     End Sub
 
     Public Sub LoadProject()
-        Dim saveFileDialog = New OpenFileDialog()
+        Dim openDialog = New OpenFileDialog()
         Dim strFileName As String = ""
-        saveFileDialog.Title = "Apri progetto"
-        saveFileDialog.InitialDirectory = "c:"
-        saveFileDialog.Filter = "xml files (*.xml)|*.xml|All files (*.*)|*.*"
-        saveFileDialog.FilterIndex = 2
-        saveFileDialog.RestoreDirectory = True
-        If (saveFileDialog.ShowDialog() = DialogResult.OK) Then
-            strFileName = saveFileDialog.FileName
+        openDialog.Title = "Apri progetto"
+        openDialog.InitialDirectory = "c:"
+        openDialog.Filter = "xml files (*.xml)|*.xml|All files (*.*)|*.*"
+        openDialog.FilterIndex = 2
+        openDialog.RestoreDirectory = True
+        If (openDialog.ShowDialog() = DialogResult.OK) Then
+            strFileName = openDialog.FileName
         End If
 
         If Not strFileName = "" Then
